@@ -1,0 +1,63 @@
+using Dop.Export.Interfaces.Session;
+using Dop.Export.Interfaces.Tasks;
+using LandeZa.OpticsPro.Export.Print.Interfaces;
+using LandeZa.OpticsPro.Export.Print.Service;
+using LandeZa.OpticsPro.Interfaces;
+using LandeZa.OpticsPro.Interfaces.Progression;
+using DxONET.Extensibility;
+using DxONET.Helpers;
+using DxONET.Interfaces;
+
+namespace LandeZa.OpticsPro.Export.Print.Plugin
+{
+	internal class LegacyExportTask : IExportTask
+	{
+		private readonly IProgression progression;
+		private readonly IPrintSessionExporter sessionExporter;
+
+		/// <summary>
+		/// Builds the exporter at once, so its progression exists before Execute is called.
+		/// </summary>
+		public LegacyExportTask(IExportSession exportSession)
+		{
+			IDopProductDescription dopProductDescription = ServiceLocatorHelperExtension.ServiceLocator(Services.Helper).GetModule<IDopProductDescription>();
+			IDopSelectionManager dopSelectionService = ServiceLocatorHelperExtension.ServiceLocator(Services.Helper).GetService<IDopSelectionManager>();
+			sessionExporter = new PrintSessionExporter((IPrintSession) exportSession, dopProductDescription, dopSelectionService,
+			   PrinterDocumentWriterFactory.Instance, DispatcherHelper.Instance);
+			this.progression = sessionExporter.Progression;
+		}
+
+		#region IExportTask Members
+
+		/// <summary>
+		/// Blocks until the print session reaches Completed or Error.
+		/// </summary>
+		public void Execute()
+		{
+			this.sessionExporter.Print();
+		}
+
+		public bool WaitForCompletion(int millisecondsTimeout = -1)
+		{
+			// the blocking wait is done by the print session itself 
+			return true;
+		}
+
+		public void Cancel()
+		{
+			this.sessionExporter.Cancel();
+		}
+
+		public IProgression Progression
+		{
+			get { return this.progression; }
+		}
+
+		public ExportFeature Features
+		{
+			get { return ExportFeature.None; }
+		}
+
+		#endregion
+	}
+}
