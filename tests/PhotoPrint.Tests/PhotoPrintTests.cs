@@ -1,0 +1,100 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Threading;
+using Newtonsoft.Json;
+using Newtonsoft.Json.Linq;
+using Xunit;
+
+// Runs the photo print command as its user does: the built program started with arguments, its JSON
+// read from standard output. Needs cupsd with the cups-pdf queue named PDF.
+public class PhotoPrintTests
+{
+    static readonly string Exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PhotoPrint.exe");
+
+    static (int code, string[] lines) Run(string dir, params string[] args)
+    {
+        var info = new ProcessStartInfo("mono", "\"" + Exe + "\" " + string.Join(" ", args.Select(a => "\"" + a.Replace("\"", "\\\"") + "\"")))
+        {
+            UseShellExecute = false, RedirectStandardOutput = true, WorkingDirectory = dir
+        };
+        using (var p = Process.Start(info))
+        {
+            string output = p.StandardOutput.ReadToEnd();
+            p.WaitForExit();
+            return (p.ExitCode, output.Split(new[] { '\n' }, StringSplitOptions.RemoveEmptyEntries));
+        }
+    }
+
+    [Fact]
+    public void Printers_ListsThePdfQueue()
+    {
+        var (code, lines) = Run(Path.GetTempPath(), "printers");
+        Assert.Equal(0, code);
+        Assert.Contains(JArray.Parse(lines[0]), p => (string)p["printer_name"] == "PDF");
+    }
+
+    [Fact]
+    public void Papers_ListsSizesInHundredthsOfAnInch()
+    {
+        var (code, lines) = Run(Path.GetTempPath(), "papers", "{\"printer_name\":\"PDF\"}");
+        Assert.Equal(0, code);
+        var letter = JArray.Parse(lines[0]).Single(p => (string)p["paper_name"] == "US Letter");
+        Assert.Equal(850, (int)letter["paper_width"]);
+        Assert.Equal(1100, (int)letter["paper_height"]);
+    }
+
+    [Theory]
+    [InlineData("Please input arguments")]
+    [InlineData("Please input printer name", "papers")]
+    [InlineData("to few or to many argument for printing", "a", "b")]
+    public void ArgumentErrors_Give422(string message, params string[] args)
+    {
+        var (code, lines) = Run(Path.GetTempPath(), args);
+        Assert.Equal(1, code);
+        var reply = JObject.Parse(lines[0]);
+        Assert.Equal(422, (int)reply["code"]);
+        Assert.Equal(message, (string)reply["message"]);
+    }
+
+    [Fact]
+    public void PrintJob_DownloadsThePhotoAndPrintsIt()
+    {
+        string dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName;
+        var photo = new System.Drawing.Bitmap(60, 40);
+        var stream = new MemoryStream();
+        photo.Save(stream, System.Drawing.Imaging.ImageFormat.Jpeg);
+        var listener = new HttpListener();
+        listener.Prefixes.Add("http://127.0.0.1:18765/");
+        listener.Start();
+        new Thread(() =>
+        {
+            var context = listener.GetContext();
+            context.Response.OutputStream.Write(stream.ToArray(), 0, (int)stream.Length);
+            context.Response.Close();
+        }).Start();
+        string paper = Run(dir, "papers", "{\"printer_name\":\"PDF\"}").lines[0];
+        var a4 = JArray.Parse(paper).Single(p => (string)p["paper_name"] == "A4").ToString(Formatting.None);
+        int jobsBefore = CompletedJobs();
+
+        var (code, lines) = Run(dir, "{\"_id\":\"x1\",\"id\":\"42\",\"link\":\"http://127.0.0.1:18765/photo.jpg\",\"filename\":\"photo.jpg\",\"qty\":1}", "{\"printer_name\":\"PDF\"}", a4);
+        listener.Stop();
+
+        Assert.Equal(0, code);
+        Assert.Equal(new[] { "Printing", "Success" }, lines.Select(l => (string)JObject.Parse(l)["status"]));
+        Assert.All(lines, l => Assert.Equal("42", (string)JObject.Parse(l)["id"]));
+        Assert.False(File.Exists(Path.Combine(dir, "image.jpeg")));
+        Assert.True(SpinWait.SpinUntil(() => CompletedJobs() > jobsBefore, 20000));
+    }
+
+    static int CompletedJobs()
+    {
+        var info = new ProcessStartInfo("lpstat", "-W completed -o PDF") { UseShellExecute = false, RedirectStandardOutput = true };
+        using (var p = Process.Start(info))
+        {
+            return p.StandardOutput.ReadToEnd().Split(new[] { '\n' }, StringSplitOptions.RemoveEmptyEntries).Length;
+        }
+    }
+}
