@@ -155,7 +155,7 @@ namespace NorbeLix
                 else
                 {
                     bool isOther = false;
-                    if (!isOther)
+                    if (!isOther && oInfo.Message.Length == 0)
                     {
                         string value = "";
 

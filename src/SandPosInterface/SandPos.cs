@@ -50,7 +50,6 @@ namespace SandPosInterface
             {
                 System.Threading.Thread.Sleep(1000);
             }
-            ispaying = true;
             bool blnResult = false;
             decimal dToPayAmt = Math.Abs(oInfo.TradeMoney);
 
@@ -104,6 +103,7 @@ namespace SandPosInterface
 
             StringBuilder sbRecvData = new StringBuilder(324 + 323);
 
+            ispaying = true;
             try
             {
                 int nResult;

@@ -713,7 +713,7 @@ Namespace Print
 
                 ' A template or printer setup is offered only when the chosen print type is
                 ' NoPrint.
-                If pPrintSelect.SelectPrintType() = BRAVEVAN_EnumPrintType.NoPrint Then
+                If pPrintSelect.SelectPrintType = BRAVEVAN_EnumPrintType.NoPrint Then
                     If pPrintSelect.SelectTemplate Then
                         Me.OpenTemplate()
                     Else
@@ -773,7 +773,7 @@ Namespace Print
 
                     Me.m_Map.SetMapScale(pPrintSelect.PrintScale, pPoint)
                 End If
-                If pPrintSelect.SelectPrintType() = BRAVEVAN_EnumPrintType.NoPrint Then
+                If pPrintSelect.SelectPrintType = BRAVEVAN_EnumPrintType.NoPrint Then
                     If pPrintSelect.SelectTemplate Then
                         Me.OpenTemplate()
                     Else

@@ -16,7 +16,8 @@ namespace Print
     public class Epson
     {
         //小票打印机名称
-        private const string PRINTER_NAME = "EPSON TM-T88V Receipt";
+        //可由环境变量EPSON_PRINTER指定
+        private static readonly string PRINTER_NAME = Environment.GetEnvironmentVariable("EPSON_PRINTER") ?? "EPSON TM-T88V Receipt";
 
         private static com.epson.pos.driver.StatusAPI m_objAPI;
 

@@ -27,9 +27,7 @@ namespace Print
         {
             PrinterSettings settings = new PrinterSettings();
             settings.PrinterName = printerName;
-            PrinterResolution[] resolutions = new PrinterResolution[settings.PrinterResolutions.Count];
-            settings.PrinterResolutions.CopyTo(resolutions, 0);
-            int dpi = resolutions[settings.PrinterResolutions.Count - 1].X;
+            int dpi = settings.PrinterResolutions[settings.PrinterResolutions.Count - 1].X;
             PRINT_DPI = dpi;
         }
 
@@ -39,9 +37,7 @@ namespace Print
             //方法2：获取打印机最大dpi
             PrinterSettings settings = new PrinterSettings();
             settings.PrinterName = printerName;
-            PrinterResolution[] resolutions = new PrinterResolution[settings.PrinterResolutions.Count];
-            settings.PrinterResolutions.CopyTo(resolutions, 0);
-            int dpi = resolutions[settings.PrinterResolutions.Count - 1].X;
+            int dpi = settings.PrinterResolutions[settings.PrinterResolutions.Count - 1].X;
             PRINT_DPI = dpi;
             TEMP_IMAGE_NAME = imageName;
         }
@@ -1162,6 +1158,166 @@ namespace Print
             graph.Dispose();
             return TEMP_IMAGE_NAME;
 
+        }
+
+        /// <summary>
+        /// 电子秤小票打印机(FENTAREL)的小票图片：与getPrintImageForTLD的格式相同，每行若干
+        /// {"fontSize":"n","top":t,"left":l,...}文本，商品行按index分隔，barcode打印为二维码
+        /// </summary>
+        public string getPrintImageForFENTAREL(String pageWidth, String message, bool supMidOfPrint, int fontAdd, double leftAddSpace, int rowSpaceAdd, FontStyle fontStyle)
+        {
+            int width = 0, height = 0, ph = -1;
+            //目标图像宽度和高度计算
+            if (PRINT_DPI > 0)
+            {
+                width = getSizeByDpi(double.Parse(pageWidth), PRINT_DPI);
+            }
+            else if (SYSTEM_DPIX > 0 || SYSTEM_DPIY > 0)
+            {
+                width = (int)(double.Parse(pageWidth) * 10 * 8);
+            }
+            int dpiX = PRINT_DPI > 0 ? PRINT_DPI : SYSTEM_DPIX;
+            int dpiY = PRINT_DPI > 0 ? PRINT_DPI : SYSTEM_DPIY;
+            //获取需要的内容/开票商品行数/左侧空大小
+            int[] re = getNeedInfo(message, fontAdd, rowSpaceAdd);
+            ph = re[1] - 1;
+            LEFT_SPACE = re[3] / 80.0;
+            height = re[0] + 120;
+            Bitmap image = new Bitmap(width, height);
+            Graphics graph = Graphics.FromImage(image);
+            graph.Clear(Color.White);
+            bool isFirstIndex = true;
+            int index = -1, pcount = 0, addTop = 0, Maxindex = 0;
+            int txttop = 0, txtleft = 0, fontsize = 10;
+            string fontName = FONT;
+            foreach (var item in message.Split('\n'))
+            {
+                if (item.Contains("{") && item.Length > 0)
+                {
+                    foreach (var ch in item.Split('{'))
+                    {
+                        if (ch.Trim() == "")
+                        {
+                            continue;
+                        }
+                        string item2 = ch.Trim();
+                        string msg = item2.Substring(item2.IndexOf("}") + 1).Trim();
+                        int fontSize = 10 + fontAdd, top1 = 0, left1 = 0, width5 = width;
+                        string printtype = "";
+                        StringFormat sf = new StringFormat();
+                        fontName = FONT;
+                        foreach (var li in ch.Split(','))
+                        {
+                            if (li.Contains("\"fontSize\":"))
+                            {
+                                fontSize = Convert.ToInt32(double.Parse(li.Substring(li.IndexOf(":") + 2, li.Length - 1 - (li.IndexOf(":") + 2)))) + fontAdd;
+                            }
+                            else if (li.Contains("\"top\":"))
+                            {
+                                top1 = Convert.ToInt32(double.Parse(li.Substring(li.IndexOf(":") + 1)) * 60);
+                                if (PRINT_DPI > 0)
+                                {
+                                    top1 = getSizeByDpi(top1 / 100.0, PRINT_DPI);
+                                }
+                            }
+                            else if (li.Contains("\"left\":"))
+                            {
+                                left1 = Convert.ToInt32((double.Parse(li.Substring(li.IndexOf(":") + 1)) + LEFT_SPACE + leftAddSpace) * 80);
+                            }
+                            else if (li.Contains("\"index\":"))
+                            {
+                                index = Convert.ToInt32(double.Parse(li.Substring(li.IndexOf(":") + 1)));
+                                //商品之间的距离
+                                if (isFirstIndex && index > -1 && pcount == index)
+                                {
+                                    Maxindex = Maxindex < top1 ? top1 : Maxindex;
+                                }
+                                if (index > 0 && pcount != index && Maxindex > 0)
+                                {
+                                    PRODUCT_SPACE = isFirstIndex ? Maxindex - top1 + rowSpaceAdd : new Font(FONT, fontSize, fontStyle).Height + rowSpaceAdd;
+                                    addTop += PRODUCT_SPACE;
+                                }
+                                if (index == ph && index > -1)
+                                {
+                                    isFirstIndex = false;
+                                }
+                                pcount = index;
+                            }
+                            else if (li.Contains("\"width\":"))
+                            {
+                                width5 = Convert.ToInt32(double.Parse(li.Substring(li.IndexOf(":") + 1)) * 80);
+                            }
+                            else if (li.Contains("\"fontName\":"))
+                            {
+                                fontName = li.Substring(li.IndexOf(":") + 1);
+                                fontName = fontName.Substring(1, fontName.Length - 2);
+                            }
+                            else if (li.Contains("\"HorAlignment\":"))
+                            {
+                                string alaiment = li.Substring(li.IndexOf(":") + 1);
+                                alaiment = alaiment.Substring(1, alaiment.Length - 2);
+                                sf.Alignment = alaiment.Equals("Center") ? StringAlignment.Center : alaiment.Equals("Right") ? StringAlignment.Far : StringAlignment.Near;
+                            }
+                            else if (li.Contains("\"printtype\":"))
+                            {
+                                printtype = li.Substring(li.IndexOf(":") + 2, li.IndexOf("}") - 1 - li.IndexOf(":") - 2);
+                            }
+                        }
+                        int x = getSizeByDpi(Math.Abs(left1) / 100.0, dpiX);
+                        int y = getSizeByDpi((Math.Abs(top1) + addTop) / 100.0, dpiY);
+                        if (printtype.Equals("barcode"))
+                        {
+                            //二维码
+                            string codeStr = msg.Contains("$") ? msg.Substring(msg.IndexOf("$") + 1) : msg;
+                            if (codeStr.Length > 0 && !codeStr.Equals("undefined"))
+                            {
+                                int size = PRINT_DPI > 0 ? getSizeByDpi(1.5, PRINT_DPI) : 200;
+                                Bitmap codeBitmap = CreateQRCode.code(codeStr, 4, 4, 0, 0, false);
+                                graph.DrawImage(codeBitmap, new Rectangle(x, y, size, size));
+                                codeBitmap.Dispose();
+                                addTop += size * 100 / dpiY;
+                            }
+                            continue;
+                        }
+                        if (fontName == "")
+                        {
+                            fontName = FONT;
+                        }
+                        Font font = new Font(fontName, fontSize, fontStyle);
+                        if (supMidOfPrint)
+                        {
+                            graph.DrawString(msg, font, Brushes.Black, new Rectangle(x, y, width5, font.Height), sf);
+                        }
+                        else
+                        {
+                            graph.DrawString(msg, font, Brushes.Black, x, y);
+                        }
+                        font.Dispose();
+                        txtleft = x;
+                        txttop = y;
+                        fontsize = fontSize;
+                    }
+                }
+                else if (item.Trim().Length > 0)
+                {
+                    //没有格式的行接在上一行下面
+                    Font font = new Font(fontName, fontsize, fontStyle);
+                    txttop += font.Height + 4;
+                    graph.DrawString(item.Trim(), font, Brushes.Black, txtleft, txttop);
+                    font.Dispose();
+                }
+            }
+            //保存位图
+            System.Drawing.Imaging.Encoder enc = System.Drawing.Imaging.Encoder.Quality;
+            ImageCodecInfo ici = GetEncoderInfo("image/bmp");
+            System.Drawing.Imaging.EncoderParameters ep = new System.Drawing.Imaging.EncoderParameters(1);
+            ep.Param[0] = new System.Drawing.Imaging.EncoderParameter(enc, (long)24);
+            Bitmap monoImage = image.Clone(new Rectangle(0, 0, image.Width, image.Height), System.Drawing.Imaging.PixelFormat.Format1bppIndexed);
+            monoImage.Save(TEMP_IMAGE_NAME, ici, ep);
+            image.Dispose();
+            monoImage.Dispose();
+            graph.Dispose();
+            return TEMP_IMAGE_NAME;
         }
 
         public string getPrintImageForWJPrinter(String pageWidth, String message, int fontAdd, double leftAddSpace, int rowSpaceAdd, FontStyle fontStyle)

@@ -20,7 +20,7 @@ namespace print
                                                   int dwCreationDisposition, int dwFlagsAndAttributes,
                                                   int hTemplateFile); 
 
-        string prnPort = "LPT1";
+        string prnPort = "LPT1";//默认LPT1口
       
         public LPTPrinter() {}
 
@@ -30,6 +30,11 @@ namespace print
         }
      
         //打印
+        /// <summary>
+        /// 打印一行数据
+        /// </summary>
+        /// <param name="str">数据字符串</param>
+        /// <returns></returns>
 		public bool PrintLine(string str)
 		{
 			// Share mode 0 opens the port exclusively, and OPEN_EXISTING fails if the port is

@@ -64,7 +64,7 @@ namespace print {
             result = lptPrinter.PrintLine(str);
             // PrintLine has already run by this point. The returned task only carries its bool, so
             // the printing happens synchronously inside PrintAsync itself.
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -119,7 +119,7 @@ namespace print {
             // The bool from PrintLine is the value the caller finally receives, carried by the
             // task built on the next line.
             result = serialPortPrinter.PrintLine(str);
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -179,7 +179,7 @@ namespace print {
 
             // result keeps its initial true, so the task reports true even when every item was
             // skipped.
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -233,7 +233,7 @@ namespace print {
                 }
             }
 
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -258,7 +258,7 @@ namespace print {
             // The call is made through the Instance property, so every request reaches the same
             // secondary-screen object that Refresh and Close also use.
             MutliScreen.Instance.ShowOnSecondaryScreen(url);
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -295,7 +295,7 @@ namespace print {
         {
             bool result = true;
             MutliScreen.Instance.RefreshSecondaryScreen(type, message);
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
 
@@ -321,7 +321,7 @@ namespace print {
             // inside an async method's body, it is carried back to the caller in the returned
             // task.
             MutliScreen.Instance.CloseSecondaryScreen();
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -344,7 +344,7 @@ namespace print {
             // open() runs before the task is created, so its string is already fixed when the task
             // object is built.
             string result = FreshWay.Instance.open();
-            return new Task<string>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -400,7 +400,7 @@ namespace print {
             // close() takes no arguments and its outcome is not reflected in result, which stays
             // true.
             FreshWay.Instance.close();
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -426,7 +426,7 @@ namespace print {
             // the caller sees.
             bool result = true;
             FreshWay.Instance.zeroReset();
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -450,7 +450,7 @@ namespace print {
         {
             bool result = true;
             FreshWay.Instance.OneTouchTare();
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -474,7 +474,7 @@ namespace print {
         {
             bool result = true;
             FreshWay.Instance.ClearTare();
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -498,7 +498,7 @@ namespace print {
         {
             bool result = true;
             FreshWay.Instance.digitalTare(str);
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -522,7 +522,7 @@ namespace print {
         {
             bool result = true;
             FreshWay.Instance.OpenCashDrawer();
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -546,7 +546,7 @@ namespace print {
         {
             bool result = true;
             FreshWay.Instance.Test();
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -570,7 +570,7 @@ namespace print {
         {
             bool result = true;
             FreshWay.Instance.PrintLine(input);
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -666,10 +666,9 @@ namespace print {
         /// <returns></returns>
         public async Task<object> getPrinter(object input)
         {
-            // Unlike the other unpackers, input must be a string[] at run time; an object[] that
-            // merely holds strings fails this cast with InvalidCastException. Three entries are
+            // input is the host's array (object[]; a string[] also passes). Three entries are
             // required: receipt printer, tag printer and scanner.
-            string[] printers = (string[])input;
+            object[] printers = (object[])input;
             string Printer = "";
             string TagPrinter = "";
             string Scanner = "";
@@ -819,7 +818,7 @@ namespace print {
                     {
                         // If Message is null, ToString throws here and the reply becomes the 777
                         // form instead of 888.
-                        result = "{\"code\":888,\"message\":\"" + sandPosInfo.Message.ToString() + "\"}";
+                        result = JsonConvert.SerializeObject(new { code = 888, message = sandPosInfo.Message.ToString() });
                     }
                 }
 
@@ -830,7 +829,7 @@ namespace print {
                 // Any exception from parsing, field copying, the ini write or Pay is logged in
                 // full through Logger.WriteLine. The caller receives only code 777 and the
                 // exception's Message.
-                result = "{\"code\":777,\"message\":\"" + ex.Message + "\"}";
+                result = JsonConvert.SerializeObject(new { code = 777, message = ex.Message });
                 Logger.WriteLine(ex.ToString());
                 return result;
             }
@@ -928,7 +927,7 @@ namespace print {
                         // to the 777 form.
                         string msg = obdevanPosInfo.Message.ToString();
                         msg.Replace(" ", "");
-                        result = "{\"code\":888,\"message\":\"" + msg + "\"}";
+                        result = JsonConvert.SerializeObject(new { code = 888, message = msg });
                     }
                 }
             }
@@ -937,7 +936,7 @@ namespace print {
                 // The full exception goes to the log while the reply carries only its Message. The
                 // catch returns directly, so the return after the try is never reached on this
                 // path.
-                result = "{\"code\":777,\"message\":\"" + ex.Message + "\"}";
+                result = JsonConvert.SerializeObject(new { code = 777, message = ex.Message });
                 Logger.WriteLine(ex.ToString());
                 return result;
             }
@@ -1020,13 +1019,13 @@ namespace print {
                         // A null Message throws here and turns the reply into the 777 form.
                         string msg = obdevanPosInfo.Message.ToString();
                         msg.Replace(" ", "");
-                        result = "{\"code\":888,\"message\":\"" + msg + "\"}";
+                        result = JsonConvert.SerializeObject(new { code = 888, message = msg });
                     }
                 }
             }
             catch (Exception ex)
             {
-                result = "{\"code\":777,\"message\":\"" + ex.Message + "\"}";
+                result = JsonConvert.SerializeObject(new { code = 777, message = ex.Message });
                 Logger.WriteLine(ex.ToString());
                 return result;
             }
@@ -1108,13 +1107,13 @@ namespace print {
                         // A null Message throws here, which moves the reply to 777.
                         string msg = obdevanPosInfo.Message.ToString();
                         msg.Replace(" ", "");
-                        result = "{\"code\":888,\"message\":\"" + msg + "\"}";
+                        result = JsonConvert.SerializeObject(new { code = 888, message = msg });
                     }
                 }
             }
             catch (Exception ex)
             {
-                result = "{\"code\":777,\"message\":\"" + ex.Message + "\"}";
+                result = JsonConvert.SerializeObject(new { code = 777, message = ex.Message });
                 Logger.WriteLine(ex.ToString());
                 return result;
             }
@@ -1195,7 +1194,7 @@ namespace print {
                     }
                     else
                     {
-                        result = "{\"code\":888,\"message\":\"" + bposInfo.Message.ToString() + "\"}";
+                        result = JsonConvert.SerializeObject(new { code = 888, message = bposInfo.Message.ToString() });
                         // The first failure text is saved because the retry reuses the same
                         // object, and the second Pay call's Message is what the object then holds.
                         string firstMessage = bposInfo.Message.ToString();
@@ -1213,7 +1212,7 @@ namespace print {
                             }
                             else
                             {
-                                result = "{\"code\":888,\"message\":\"" + firstMessage + "|" + bposInfo.Message.ToString() + "\"}";
+                                result = JsonConvert.SerializeObject(new { code = 888, message = firstMessage + "|" + bposInfo.Message.ToString() });
                             }
                         }
                     }
@@ -1225,7 +1224,7 @@ namespace print {
             {
                 // Exceptions from either attempt, the date conversion or a missing key all end
                 // here. They are logged in full and reported as 777.
-                result = "{\"code\":777,\"message\":\"" + ex.Message + "\"}";
+                result = JsonConvert.SerializeObject(new { code = 777, message = ex.Message });
                 Logger.WriteLine(ex.ToString());
                 return result;
             }
@@ -1302,7 +1301,7 @@ namespace print {
                     else
                     {
                         // A null Message throws here and the reply becomes 777 instead of 888.
-                        result = "{\"code\":888,\"message\":\"" + posInfo.Message.ToString() + "\"}";
+                        result = JsonConvert.SerializeObject(new { code = 888, message = posInfo.Message.ToString() });
                     }
                 }
 
@@ -1311,7 +1310,7 @@ namespace print {
             catch (Exception ex)
             {
                 // Logs the full exception and replies with code 777 and the exception's Message.
-                result = "{\"code\":777,\"message\":\"" + ex.Message + "\"}";
+                result = JsonConvert.SerializeObject(new { code = 777, message = ex.Message });
                 Logger.WriteLine(ex.ToString());
                 return result;
             }
@@ -1340,7 +1339,7 @@ namespace print {
             bool result = true;
             // printHtml runs before the task is built. Its own outcome does not change result.
             Aclas.Instance.printHtml(input);
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -1394,7 +1393,7 @@ namespace print {
         {
             bool result = true;
             Aclas.Instance.zeroReset();
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -1418,7 +1417,7 @@ namespace print {
         {
             bool result = true;
             Aclas.Instance.tare();
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -1441,7 +1440,7 @@ namespace print {
         {
             bool result = true;
             Aclas.Instance.preTare(str);
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -1464,7 +1463,7 @@ namespace print {
         {
             bool result = true;
             Aclas.Instance.openCashDrawer();
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
         //////////////////////////////////爱佳仕::end
 
@@ -1490,7 +1489,7 @@ namespace print {
         {
             bool result = true;
             Hisence.Instance.OpenCashDrawer();
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -1608,7 +1607,7 @@ namespace print {
         {
             bool result = true;
             Zonerich.Instance.OneTouchTare();
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -1618,8 +1617,7 @@ namespace print {
         /// <returns></returns>
         public async Task<object> ZonerichClearTare(string url)
         {
-            // url is not used by ZonerichClearTare, whose helper builds its reply without reaching
-            // the Zonerich object.
+            // url is not used. The tare is cleared through Zonerich.Instance.ClearTare.
             return await ZonerichClearTareAsync(url);
         }
 
@@ -1631,7 +1629,8 @@ namespace print {
         private Task<bool> ZonerichClearTareAsync(string url)
         {
             bool result = true;
-            return new Task<bool>(() => result);
+            Zonerich.Instance.ClearTare();
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -1654,7 +1653,7 @@ namespace print {
         {
             bool result = true;
             Zonerich.Instance.PrintLine(input);
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -1713,7 +1712,7 @@ namespace print {
         {
             bool result = true;
             Zonerich.Instance.zeroReset();
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -1737,7 +1736,7 @@ namespace print {
         {
             bool result = true;
             Zonerich.Instance.digitalTare(str);
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -1760,7 +1759,7 @@ namespace print {
         {
             bool result = true;
             Zonerich.Instance.OpenCashDrawer();
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -1856,7 +1855,7 @@ namespace print {
         {
             bool result = true;
             Digital.Instance.OneTouchTare();
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -1879,7 +1878,7 @@ namespace print {
         {
             bool result = true;
             Digital.Instance.PrintLine(input);
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -1984,7 +1983,7 @@ namespace print {
         {
             bool result = true;
             Digital.Instance.zeroReset();
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -2008,7 +2007,7 @@ namespace print {
         {
             bool result = true;
             Digital.Instance.digitalTare(str);
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -2031,7 +2030,7 @@ namespace print {
         {
             bool result = true;
             Digital.Instance.OpenCashDrawer();
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         //////////////////////////////////新电子秤   end
@@ -2114,7 +2113,7 @@ namespace print {
             string printInfo = string.Empty;
             if (result)
             {
-                printInfo = "{\"code\":200,\"data\":打印成功}";
+                printInfo = JsonConvert.SerializeObject(new { code = 200, data = "打印成功" });
             }
             else
             {
@@ -2155,7 +2154,7 @@ namespace print {
             string printInfo = string.Empty;
             if (result)
             {
-                printInfo = "{\"code\":200,\"data\":打印成功}";
+                printInfo = JsonConvert.SerializeObject(new { code = 200, data = "打印成功" });
             }
             else
             {
@@ -2261,7 +2260,7 @@ namespace print {
                 }
             }
 
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -2307,7 +2306,7 @@ namespace print {
             string printInfo = string.Empty;
             if (result)
             {
-                printInfo = "{\"code\":200,\"data\":打印成功}";
+                printInfo = JsonConvert.SerializeObject(new { code = 200, data = "打印成功" });
             }
             else
             {
@@ -2340,7 +2339,7 @@ namespace print {
             // ESCPrintLineAndCodeAsync.
             string defaultPrinterName = pd.PrinterSettings.PrinterName;
             ESCPrinter.Instance.OpenCashbox(defaultPrinterName);
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
         /// <summary>
         /// Takes the same four positional arguments as PrintTSCPriceTag, but routes to
@@ -2389,7 +2388,7 @@ namespace print {
                 }
             }
 
-            return new Task<bool>(() => result);
+            return Task.FromResult(result);
         }
 
         /// <summary>
@@ -2430,7 +2429,7 @@ namespace print {
             // text once PrintTextAndImage returns without throwing.
             if (result)
             {
-                message = "{\"code\":200,\"data\":打印成功}";
+                message = JsonConvert.SerializeObject(new { code = 200, data = "打印成功" });
             }
             else
             {
@@ -2476,7 +2475,7 @@ namespace print {
             ptjk.PrintImage(pageWidth, message, printerName);
             if (result)
             {
-                message = "{\"code\":200,\"data\":打印成功}";
+                message = JsonConvert.SerializeObject(new { code = 200, data = "打印成功" });
             }
             else
             {
@@ -2529,7 +2528,7 @@ namespace print {
             rongTa.NetworkPrint(portName, pageWidth, message, printerName, key, isUnique);
             if (result)
             {
-                message = "{\"code\":200,\"data\":打印成功}";
+                message = JsonConvert.SerializeObject(new { code = 200, data = "打印成功" });
             }
             else
             {
@@ -2581,7 +2580,7 @@ namespace print {
             int result = rongTa.NetworkPrintText(portName, pageWidth, message, printerName, key, isUnique);
             if (result == 1)
             {
-                message = "{\"code\":200,\"data\":打印成功}";
+                message = JsonConvert.SerializeObject(new { code = 200, data = "打印成功" });
             }
             else if (result == 2)
             {
@@ -2637,7 +2636,7 @@ namespace print {
             string printInfo = string.Empty;
             if (result)
             {
-                printInfo = "{\"code\":200,\"data\":打印成功}";
+                printInfo = JsonConvert.SerializeObject(new { code = 200, data = "打印成功" });
             }
             else
             {
@@ -2669,12 +2668,10 @@ namespace print {
                 {
                     //金额
                     BrariRix.CYRIBEXPayInfo obdevanPosInfo = new BrariRix.CYRIBEXPayInfo();
-                    // Money is cut at the first '.', and both thisSaleMoney and saleMoney get the
-                    // whole-number part as text. "12.50" becomes "12", and a value without '.'
-                    // passes unchanged. No rounding happens, and a missing Money key throws into
-                    // 777.
-                    obdevanPosInfo.thisSaleMoney = jsonMessage["Money"].ToString().Split('.')[0];
-                    obdevanPosInfo.saleMoney = jsonMessage["Money"].ToString().Split('.')[0];
+                    // Money goes as sent, cents included, to both thisSaleMoney and saleMoney
+                    // ("12.50" stays "12.50"). A missing Money key throws into 777.
+                    obdevanPosInfo.thisSaleMoney = jsonMessage["Money"].ToString();
+                    obdevanPosInfo.saleMoney = jsonMessage["Money"].ToString();
 
                     //商户代码
                     if (jsonMessage.ContainsKey("storeCode"))
@@ -2705,13 +2702,13 @@ namespace print {
                         // A null message throws on ToString and turns the reply into 777.
                         string msg = obdevanPosInfo.message.ToString();
                         msg.Replace(" ", "");
-                        result = "{\"code\":888,\"message\":\"" + msg + "\"}";
+                        result = JsonConvert.SerializeObject(new { code = 888, message = msg });
                     }
                 }
             }
             catch (Exception ex)
             {
-                result = "{\"code\":777,\"message\":\"" + ex.Message + "\"}";
+                result = JsonConvert.SerializeObject(new { code = 777, message = ex.Message });
                 Logger.WriteLine(ex.ToString());
                 return result;
             }
@@ -2787,7 +2784,7 @@ namespace print {
                     }
                     else
                     {
-                        result = "{\"code\":888,\"message\":\"" + posInfo.Message.ToString() + "\"}";
+                        result = JsonConvert.SerializeObject(new { code = 888, message = posInfo.Message.ToString() });
                     }
                 }
 
@@ -2796,7 +2793,7 @@ namespace print {
             catch (Exception ex)
             {
                 // Logs the full exception and replies 777 with only its Message.
-                result = "{\"code\":777,\"message\":\"" + ex.Message + "\"}";
+                result = JsonConvert.SerializeObject(new { code = 777, message = ex.Message });
                 Logger.WriteLine(ex.ToString());
                 return result;
             }
@@ -2868,7 +2865,7 @@ namespace print {
                     }
                     else
                     {
-                        result = "{\"code\":888,\"message\":\"" + posInfo.Message.ToString() + "\"}";
+                        result = JsonConvert.SerializeObject(new { code = 888, message = posInfo.Message.ToString() });
                     }
                 }
 
@@ -2878,7 +2875,7 @@ namespace print {
             {
                 // Any exception, including a missing required key, is logged and reported as 777
                 // with its Message.
-                result = "{\"code\":777,\"message\":\"" + ex.Message + "\"}";
+                result = JsonConvert.SerializeObject(new { code = 777, message = ex.Message });
                 Logger.WriteLine(ex.ToString());
                 return result;
             }

@@ -82,7 +82,7 @@ namespace print
                 barCodeContent = "";
                 qrBarcode = false;
                 qrBarcodeContent = "";
-                openport("Gprinter GP-1524T");
+                openport(printerName);
                 setup(pageWidth, pageHeight, "4", "8", "0", "2", "0");
                 clearbuffer();
                 string[] strBody = message.Split('@');

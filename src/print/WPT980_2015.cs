@@ -17,7 +17,8 @@ namespace print
         //印刷するテスチュファウル名
         public static string IMAGE_NAME = "";
         // プリンターの名前
-        public static string PRINTER_NAME = "WP-T800 Ver.2.95";
+        // 可由环境变量WPT980_PRINTER指定
+        public static string PRINTER_NAME = Environment.GetEnvironmentVariable("WPT980_PRINTER") ?? "WP-T800 Ver.2.95";
 
         // 印刷オブジェクトのインスタンス
         public object inputObject;

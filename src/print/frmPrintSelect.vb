@@ -9,6 +9,13 @@ Public Class frmPrintSelect
     ''' </summary>
     Public PrintScale As Double = 500
 
+    ''' <summary>
+    ''' Shows the scale the caller suggested in PrintScale.
+    ''' </summary>
+    Private Sub frmPrintSelect_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        cboPrintScale.Text = PrintScale.ToString()
+    End Sub
+
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
         '------------------------------------------------------------------------------
         ' 方法名称：btnOK_Click

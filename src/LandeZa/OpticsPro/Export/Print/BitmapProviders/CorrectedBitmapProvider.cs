@@ -54,7 +54,7 @@ namespace LandeZa.OpticsPro.Export.Print.BitmapProviders
         {
             // The processed output already carries the final orientation, so no further rotation
             // is applied.
-            get { return ImageRotation.NoRotation; }
+            get { return ImageRotation.None; }
         }
 
         public void RequestProcess(double widthDiu, double heightDiu, int resolutionDpi, IColorManagementSettings colorSettings)
@@ -72,9 +72,9 @@ namespace LandeZa.OpticsPro.Export.Print.BitmapProviders
             outputSettings.OutputWidth = outputWidth;
             outputSettings.CustomResolution = resolutionDpi;
 
-            // Internal mode always outputs sRGB; any other mode uses the custom profile, its
+            // Printer-managed mode always outputs sRGB; any other mode uses the custom profile, its
             // rendering intent and an explicit EXIF field mask.
-            if (colorSettings.SelectedColorManagementMode == ColorManagementMode.Internal)
+            if (colorSettings.SelectedColorManagementMode == Interfaces.Models.ColorManagementMode.ManagedByPrinter)
             {
                 outputSettings.IccProfile = ImageIccProfile.sRGB;
             }

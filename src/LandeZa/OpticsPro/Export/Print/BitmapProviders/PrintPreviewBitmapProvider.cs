@@ -4,6 +4,7 @@ using System.Diagnostics.CodeAnalysis;
 using LandeZa.OpticsPro.Export.Print.Interfaces;
 using LandeZa.OpticsPro.Export.Print.Interfaces.BitmapProviders;
 using LandeZa.OpticsPro.Export.Print.Interfaces.Models;
+using LandeZa.OpticsPro.Interfaces;
 using LandeZa.OpticsPro.Interfaces.Processing;
 using LandeZa.OpticsPro.Interfaces.Thumbnail;
 using DxONET.UI;

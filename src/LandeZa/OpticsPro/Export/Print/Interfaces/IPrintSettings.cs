@@ -1,3 +1,10 @@
+/*
+ * Bundles the layout, printer, caption and colour settings of a print job into one object that
+ * also loads and saves them.
+ */
+using System.Printing;
+using System.Windows;
+
 namespace LandeZa.OpticsPro.Export.Print.Interfaces
 {
     using LandeZa.OpticsPro.Export.Print.Interfaces.Models;

@@ -6,6 +6,7 @@ using LandeZa.OpticsPro.Export.Print.Interfaces.Models;
 using LandeZa.OpticsPro.Export.Print.Properties;
 using LandeZa.OpticsPro.Export.Print.Utils;
 using LandeZa.OpticsPro.Export.Print.ViewModels;
+using PageOrientation = System.Printing.PageOrientation;
 
 namespace LandeZa.OpticsPro.Export.Print.Models
 {

@@ -9,6 +9,8 @@ namespace LandeZa.OpticsPro.Export.Print.Models
     using LandeZa.OpticsPro.Export.Print.Properties;
     using LandeZa.OpticsPro.Export.Print.Utils;
     using LandeZa.OpticsPro.Export.Print.ViewModels;
+    using MetadataPosition = LandeZa.OpticsPro.Export.Print.Interfaces.Models.MetadataPosition;
+    using MetadataType = LandeZa.OpticsPro.Export.Print.Interfaces.Models.MetadataType;
 
     /// <summary>
     /// Caption settings for printing. Every setter raises CaptionChanged or FontChanged, even when

@@ -1,4 +1,5 @@
 using System.ComponentModel.Composition;
+using System.Windows.Input;
 using Dop.Export.Interfaces;
 using Dop.Export.Interfaces.ActionCommand;
 using Dop.Export.Interfaces.Control;
@@ -7,14 +8,37 @@ using Dop.Export.Interfaces.Session;
 using Dop.Export.Interfaces.Tasks;
 using LandeZa.OpticsPro.Export.Print.Processing;
 using LandeZa.OpticsPro.Export.Print.Properties;
+using LandeZa.OpticsPro.Activation.Interfaces;
+using LandeZa.OpticsPro.Export.Print.Interfaces;
 using LandeZa.OpticsPro.Interfaces;
 using LandeZa.OpticsPro.Interfaces.Progression;
 
 namespace LandeZa.OpticsPro.Export.Print.Plugin
 {
+	[Export(typeof(IExportPlugin))]
 	[PartCreationPolicy(CreationPolicy.Shared)]
 	public class PrintPlugin : IExportPlugin
 	{
+		/// <summary>
+		/// The export framework builds the plug-in once; its sessions keep their rendered images
+		/// under the print service's temporary folder, which the service empties at start-up. The
+		/// trial state is handed on to the print control.
+		/// </summary>
+		[ImportingConstructor]
+		public PrintPlugin(IOpticsProFeature opticsProFeature, IPrintService printService)
+		{
+			Description = new PrintDescription();
+			CommandDescriptor = new PrintCommandDescriptor();
+			ExportItemFactory = new PrintExportItemFactory();
+			ExportControlFactory = new PrintExportControlFactory(opticsProFeature);
+			ExportSessionFactory = new PrintExportSessionFactory(printService.TemporaryPrintFilesFolder);
+			ExportTaskFactory = new PrintExportTaskFactory();
+			// Printing offers no action commands.
+			ActionCommandFactory = null;
+			ProgressionWindowOptions = new PrintProgressionOptions();
+			ProgressionFormatter = new PrintProgressionDescription();
+		}
+
 		#region IExportPlugin Members
 
 		public IDescription Description { get; private set; }
@@ -34,6 +58,43 @@ namespace LandeZa.OpticsPro.Export.Print.Plugin
 		public IProgressionWindowOptions ProgressionWindowOptions { get; private set; }
 
 		public IProgressionFormatter ProgressionFormatter { get; private set; }
+
+		#endregion
+	}
+
+	public class PrintDescription : IDescription
+	{
+		#region IDescription Members
+
+		public string Name
+		{
+			get { return Resources.PrintWindowTitle; }
+		}
+
+		#endregion
+	}
+
+	/// <summary>
+	/// The export command is offered as Print, on Ctrl+P like the print command.
+	/// </summary>
+	public class PrintCommandDescriptor : IExportCommandDescriptor
+	{
+		#region IExportCommandDescriptor Members
+
+		public string Text
+		{
+			get { return Resources.PrintWindowTitle; }
+		}
+
+		public Key Key
+		{
+			get { return Key.P; }
+		}
+
+		public ModifierKeys Modifiers
+		{
+			get { return ModifierKeys.Control; }
+		}
 
 		#endregion
 	}

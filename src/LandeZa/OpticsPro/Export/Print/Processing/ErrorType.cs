@@ -1,3 +1,6 @@
+/*
+ * Classifies why printing stopped; Undefined is the default zero value.
+ */
 namespace LandeZa.OpticsPro.Export.Print.Processing
 {
     /// <summary>

@@ -1,6 +1,7 @@
 using DxONET.Helpers;
 using DxONET.UI.UI.Progress;
 using LandeZa.OpticsPro.Export.Print.Interfaces;
+using LandeZa.OpticsPro.Export.Print.Processing;
 using LandeZa.OpticsPro.Export.Print.Utils;
 using System;
 using System.Windows;
@@ -9,7 +10,7 @@ using LandeZa.OpticsPro.Export.Print.Properties;
 
 namespace LandeZa.OpticsPro.Export.Print.Service
 {
-    public class PrintProgression : GenericProgression, IPrintProgression
+    internal class PrintProgression : GenericProgression, IPrintProgression
     {
         #region Constants
 
@@ -188,7 +189,7 @@ namespace LandeZa.OpticsPro.Export.Print.Service
 
         public void SetError(ErrorType errorType, string exceptionMessage)
         {
-            string pattern = errorType == ErrorType.Processing ? processingErrorMessage : errorType == ErrorType.Printing ? printingErrorMessage : printingCancelledMessage;
+            string pattern = errorType == ErrorType.ProcessingError ? processingErrorMessage : errorType == ErrorType.PrintingError ? printingErrorMessage : printingCancelledMessage;
             var message = string.Format(pattern, exceptionMessage);
             SetError(message);
         }

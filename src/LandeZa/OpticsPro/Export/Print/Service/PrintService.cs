@@ -2,12 +2,15 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel.Composition;
 using System.IO;
+using System.Linq;
 using System.Windows;
+using DxONET.CorrectionEngine.Settings.Interfaces;
 using DxONET.Extensibility;
 using DxONET.Logger.Extension;
 using DxONET.UI;
 using DxONET.UI.Mvvm;
 using LandeZa.OpticsPro.Interfaces;
+using LandeZa.OpticsPro.Interfaces.Processing;
 using LandeZa.OpticsPro.Export.Print.Interfaces;
 using LandeZa.OpticsPro.Export.Print.Utils;
 using GalaSoft.MvvmLight.Messaging;
@@ -101,7 +104,11 @@ namespace LandeZa.OpticsPro.Export.Print.Service
 
         public IPrintSession CreatePrintSession(IEnumerable<IDopItem> items)
         {
-            return new PrintSession(items);
+            // Each item is wrapped as the export item factory does, with the host's correction and
+            // statistics services; this command has no export status controller.
+            var serviceLocator = ServiceLocatorHelperExtension.ServiceLocator(Services.Helper);
+            return new PrintSession(items.Select(item => (IPrintItem)new PrintItem(item, null, serviceLocator.GetService<ICorrectionSettingsService>(),
+                serviceLocator.GetModule<IProcessingServiceStatistics>())), TemporaryPrintFilesFolder);
         }
 
         public void ShowPrintWindow(IPrintSession printSession)

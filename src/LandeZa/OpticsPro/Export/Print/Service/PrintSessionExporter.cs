@@ -30,7 +30,7 @@ namespace LandeZa.OpticsPro.Export.Print.Service
 		private readonly ManualResetEvent printCompletedEvent;
 		private readonly IPrintSession printSession;
 		private readonly PrintDocumentPaginator paginator;
-		private readonly PrintProgression progression;
+		private readonly Processing.PrintProgression progression;
 		private readonly IDocumentWriterFactory documentWriterFactory;
 		private readonly IDispatcherHelper dispatcherHelper;
 
@@ -62,7 +62,7 @@ namespace LandeZa.OpticsPro.Export.Print.Service
 			documentWriter = null;
 			// The ratio splits the 0..100 bar between image processing and page printing; item and
 			// page counts set the step sizes.
-			progression = new PrintProgression(ComputeProgressRatio(), (uint) this.printSession.ItemCount,
+			progression = new Processing.PrintProgression(ComputeProgressRatio(), (uint) this.printSession.ItemCount,
 				(uint) this.printSession.ComputePageCount());
 			progression.ProgressionStatusChanged += ProgressionStatusChanged;
 			// Must be set before Print; once Completed or Error, PrintProgression ignores further

@@ -2,6 +2,7 @@ using LandeZa.OpticsPro.Interfaces;
 using LandeZa.OpticsPro.Export.Print.Properties;
 using DxONET.Extensibility;
 using DxONET.Extensibility.Attributes;
+using System;
 using System.ComponentModel.Composition;
 
 namespace LandeZa.OpticsPro.Export.Print.Upgraders
@@ -27,6 +28,15 @@ namespace LandeZa.OpticsPro.Export.Print.Upgraders
         #endregion
 
         #region Public Methods
+
+        /// <summary>
+        /// The host upgrades every settings upgrader with the previous and current versions; this
+        /// one upgrades once, when its flag asks for it.
+        /// </summary>
+        public void UpgradeSettings(Version previousVersion, Version currentVersion)
+        {
+            UpgradeSettingsIfNeeded();
+        }
 
         public void UpgradeSettingsIfNeeded()
         {

@@ -155,7 +155,7 @@ namespace LandeZa.OpticsPro.Export.Print.ViewModels
         {
             get
             {
-                return this.metadataSettings.SelectedMetadata != MetadataType.None;
+                return this.metadataSettings.SelectedMetadata != Interfaces.Models.MetadataType.None;
             }
         }
 
@@ -171,11 +171,11 @@ namespace LandeZa.OpticsPro.Export.Print.ViewModels
                 // also makes the caption band height zero.
                 switch(this.metadataSettings.SelectedMetadata)
                 {
-                    case MetadataType.ImageName:
+                    case Interfaces.Models.MetadataType.ImageName:
                         return this.GetCaptionName();
-                    case MetadataType.ImageNameAndDate:
+                    case Interfaces.Models.MetadataType.ImageNameAndDate:
                         return this.GetCaptionNameAndDate();
-                    case MetadataType.Exif:
+                    case Interfaces.Models.MetadataType.Exif:
                         return this.GetCaptionNameAndExif();
                     default:
                         return string.Empty;
@@ -187,7 +187,7 @@ namespace LandeZa.OpticsPro.Export.Print.ViewModels
         /// Gets the caption position.
         /// </summary>
         /// <value>The caption position.</value>
-        public MetadataPosition CaptionPosition
+        public Interfaces.Models.MetadataPosition CaptionPosition
         {
             get
             {
@@ -384,8 +384,8 @@ namespace LandeZa.OpticsPro.Export.Print.ViewModels
         {
             // A caption placed left or right of the image takes its height away from the width,
             // since the side caption is treated as a band as thick as the text is tall.
-            if ((this.metadataSettings.SelectedMetadata != MetadataType.None) && 
-                ((this.metadataSettings.SelectedMetadataPosition == MetadataPosition.LeftOfImage) || (this.metadataSettings.SelectedMetadataPosition == MetadataPosition.RightOfImage)))
+            if ((this.metadataSettings.SelectedMetadata != Interfaces.Models.MetadataType.None) && 
+                ((this.metadataSettings.SelectedMetadataPosition == Interfaces.Models.MetadataPosition.LeftOfImage) || (this.metadataSettings.SelectedMetadataPosition == Interfaces.Models.MetadataPosition.RightOfImage)))
             {
                 return (this.layoutSettings.CellWidth - this.GetFontHeight());
             }
@@ -399,8 +399,8 @@ namespace LandeZa.OpticsPro.Export.Print.ViewModels
         {
             // A caption above or below takes its height away from the cell height; with no
             // metadata the full cell is used.
-            if ((this.metadataSettings.SelectedMetadata != MetadataType.None) && 
-                ((this.metadataSettings.SelectedMetadataPosition == MetadataPosition.AboveImage) || (this.metadataSettings.SelectedMetadataPosition == MetadataPosition.BelowImage)))
+            if ((this.metadataSettings.SelectedMetadata != Interfaces.Models.MetadataType.None) && 
+                ((this.metadataSettings.SelectedMetadataPosition == Interfaces.Models.MetadataPosition.AboveImage) || (this.metadataSettings.SelectedMetadataPosition == Interfaces.Models.MetadataPosition.BelowImage)))
             {
                 return (this.layoutSettings.CellHeight - this.GetFontHeight());
             }

@@ -1,3 +1,7 @@
+/*
+ * User-facing copy of the colour management choice with display labels; its members follow the
+ * model enum's order, so their numeric values match.
+ */
 namespace LandeZa.OpticsPro.Export.Print.ViewModels
 {
     using System.ComponentModel;

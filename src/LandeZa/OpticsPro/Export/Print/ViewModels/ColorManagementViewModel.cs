@@ -2,6 +2,7 @@ using System;
 using DxONET.ViewModel;
 using LandeZa.OpticsPro.Export.Print.Interfaces.Models;
 using LandeZa.OpticsPro.Export.Print.Icc;
+using Dop.Correction.ICC;
 using Dop.Correction.ICC.ViewModel;
 using DxONET.CorrectionEngine.Color;
 using System.Windows;

@@ -1,3 +1,7 @@
+/*
+ * Lists the units a user can pick for page measurements, each with a localizable display label;
+ * Inches comes first, so it is the zero default.
+ */
 namespace LandeZa.OpticsPro.Export.Print.ViewModels
 {
     using System.ComponentModel;

@@ -3,6 +3,8 @@ namespace LandeZa.OpticsPro.Export.Print.ViewModels
     using System.ComponentModel;
     using DxONET.LocalizationHelpers;
 
+    // Labelled copy of the model caption position; the members share order and hence numeric values,
+    // so LeftOfImage is 2 in both and casts between them match.
     /// <summary>
     /// The position of the metadata under or over the image.
     /// </summary>
@@ -35,6 +37,8 @@ namespace LandeZa.OpticsPro.Export.Print.ViewModels
         RightOfImage
     }
 
+    // Labelled copy of the model caption type with the same member order and values; Exif is shown to
+    // users as image name and metadata.
     /// <summary>
     /// The metadata type used for the caption.
     /// </summary>

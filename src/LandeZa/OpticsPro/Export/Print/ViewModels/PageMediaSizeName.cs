@@ -1,3 +1,6 @@
+/*
+ * Lists the paper sizes offered to the user, each with a display label giving its dimensions.
+ */
 namespace LandeZa.OpticsPro.Export.Print.ViewModels
 {
     using System.ComponentModel;

@@ -1,3 +1,6 @@
+/*
+ * Offers portrait or landscape, each with a display label.
+ */
 using DxONET.LocalizationHelpers;
 using System;
 using System.ComponentModel;
@@ -15,6 +18,8 @@ namespace LandeZa.OpticsPro.Export.Print.ViewModels
     {
         /// <summary>
         /// The page size is portrait. 
+        /// The numbers are explicit and stored when serialized; zero, the default, names neither
+        /// member.
         /// </summary>
         [LocalizableEnum("Portrait")]
         Portrait = 2,

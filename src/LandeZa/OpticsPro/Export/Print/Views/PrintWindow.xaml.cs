@@ -79,7 +79,8 @@ public partial class PrintWindow : IPrintWindow
     private void RegisterEvents(object dataContext)
     {
         // close window
-        Messenger.Default.Register<LandeZaDialogMessage>(this, dataContext, ShowMessageBox);
+        // (the view model sends DialogMessage, which derives from LandeZaDialogMessage)
+        Messenger.Default.Register<LandeZaDialogMessage>(this, dataContext, true, ShowMessageBox);
         Messenger.Default.Register<CloseWindowMessage>(this, dataContext, CloseDialog);
     }
 
@@ -91,7 +92,7 @@ public partial class PrintWindow : IPrintWindow
 
     private void ShowMessageBox(LandeZaDialogMessage message)
     {
-        LandeZaMessageBoxResult result = LandeZaMessageBox.Show(this, message.Content, Resources.PrintWindowTitle, message.Button, message.Icon);
+        LandeZaMessageBoxResult result = LandeZaMessageBox.Show(this, message.Content, Properties.Resources.PrintWindowTitle, message.Button, message.Icon);
         message.ProcessCallback(result);
     }
 

@@ -1,3 +1,7 @@
+/*
+ * Renders one image for printing on request and raises BitmapChanged, passing itself, so a single
+ * handler can serve many providers and then call GetBitmap.
+ */
 namespace LandeZa.OpticsPro.Export.Print.Interfaces.BitmapProviders
 {
     using System;

@@ -1,3 +1,6 @@
+/*
+ * Creates the bitmap provider that renders a given print item.
+ */
 namespace LandeZa.OpticsPro.Export.Print.Interfaces.BitmapProviders
 {
     using LandeZa.OpticsPro.Models;

@@ -1,3 +1,6 @@
+/*
+ * Says whether the printer or a custom ICC profile handles colour.
+ */
 namespace LandeZa.OpticsPro.Export.Print.Interfaces.Models
 {
     /// <summary>

@@ -1,3 +1,7 @@
+/*
+ * Holds colour settings for printing: who manages colour, the custom ICC profile path and
+ * rendering intent, and a sharpness value with its minimum, maximum and default bounds.
+ */
 namespace LandeZa.OpticsPro.Export.Print.Interfaces.Models
 {
     /// <summary>

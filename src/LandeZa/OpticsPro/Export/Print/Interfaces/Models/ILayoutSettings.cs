@@ -1,3 +1,8 @@
+/*
+ * Describes a grid of image cells on the page, with rows, columns, margins, cell size and spacing,
+ * most bounded by minimum and maximum limits. It raises separate events when the cells, the layout
+ * or the margins change.
+ */
 namespace LandeZa.OpticsPro.Export.Print.Interfaces.Models
 {
     using System;
@@ -118,6 +123,8 @@ namespace LandeZa.OpticsPro.Export.Print.Interfaces.Models
 
         /// <summary>
         /// Gets the horizontal spacing between cells. 
+        /// Spacing has only getters, so nothing in this contract writes it directly; callers only
+        /// read it back.
         /// </summary>
         double HorizontalSpacing { get; }
 

@@ -1,3 +1,7 @@
+/*
+ * Describes the caption printed with each image, covering its content, position and font, and
+ * raises events when the font or the caption changes.
+ */
 namespace LandeZa.OpticsPro.Export.Print.Interfaces.Models
 {
     using System;
@@ -61,6 +65,7 @@ namespace LandeZa.OpticsPro.Export.Print.Interfaces.Models
 
         /// <summary>
         /// Gets a value indicating whether the strikethrough is active or not.
+        /// These are read-only flags that sit beside the settable TextDecorations collection.
         /// </summary>
         bool IsStrikethrough { get; }
 

@@ -1,3 +1,8 @@
+/*
+ * Describes the printer choice for a print job: the available print queues, page sizes,
+ * orientations and resolution range, plus the print ticket and capabilities of the selected
+ * printer. It raises events when the capabilities, page sizes, margins or chosen size change.
+ */
 namespace LandeZa.OpticsPro.Export.Print.Interfaces.Models
 {
     using System;
@@ -6,6 +11,7 @@ namespace LandeZa.OpticsPro.Export.Print.Interfaces.Models
 
     /// <summary>
     /// Delegate specifying a margin has changed.
+    /// Receives the four margins in left, top, right, bottom order.
     /// </summary>
     /// <param name="left">The new left margin.</param>
     /// <param name="top">The new top margin.</param>
@@ -25,6 +31,7 @@ namespace LandeZa.OpticsPro.Export.Print.Interfaces.Models
 
         /// <summary>
         /// Event raised when the page sizes list have changed.
+        /// Passes two page size sequences, whose roles the signature leaves unnamed.
         /// </summary>
         event Action<IEnumerable<PageMediaSize>, IEnumerable<PageMediaSize>> PageSizesChanged;
 

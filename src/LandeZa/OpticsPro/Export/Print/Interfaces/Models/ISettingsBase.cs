@@ -1,3 +1,6 @@
+/*
+ * Lets every settings object load and persist its own values.
+ */
 namespace LandeZa.OpticsPro.Export.Print.Interfaces.Models
 {
     /// <summary>

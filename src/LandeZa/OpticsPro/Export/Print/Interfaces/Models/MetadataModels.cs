@@ -1,5 +1,6 @@
 namespace LandeZa.OpticsPro.Export.Print.Interfaces.Models
 {
+    // Places the caption on one side of its printed image.
     /// <summary>
     /// The position of the metadata under or over the image.
     /// </summary>
@@ -26,6 +27,7 @@ namespace LandeZa.OpticsPro.Export.Print.Interfaces.Models
         RightOfImage
     }
 
+    // Chooses what caption text, if any, prints with each image.
     /// <summary>
     /// The metadata type used for the caption.
     /// </summary>
@@ -52,6 +54,7 @@ namespace LandeZa.OpticsPro.Export.Print.Interfaces.Models
         Exif
     }
 
+    // Callback for page size changes; its height parameter comes before width.
     /// <summary>
     /// Delegate specifying the page size has changed.
     /// </summary>

@@ -1,0 +1,134 @@
+Imports System.Reflection
+Imports System.Runtime.ExceptionServices
+Imports System.Threading
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Runs a test body on its own STA thread (WinForms under Mono keeps controls on the thread that made them).
+''' </summary>
+Public Module Ui
+    Public Sub Run(ByVal body As Action)
+        Dim failure As Exception = Nothing
+        Dim t As New Thread(Sub()
+                                Try
+                                    body()
+                                Catch ex As Exception
+                                    failure = ex
+                                End Try
+                            End Sub)
+        t.SetApartmentState(ApartmentState.STA)
+        t.Start()
+        If Not t.Join(TimeSpan.FromSeconds(120)) Then Throw New TimeoutException("UI test did not finish")
+        If failure IsNot Nothing Then ExceptionDispatchInfo.Capture(failure).Throw()
+    End Sub
+
+    ''' <summary>A control of a form, by its designer name.</summary>
+    Public Function Ctl(Of T As Control)(ByVal f As Control, ByVal name As String) As T
+        Return CType(f.Controls.Find(name, True)(0), T)
+    End Function
+
+    ''' <summary>A private field of a form (components such as menu items that are not controls).</summary>
+    Public Function Field(Of T)(ByVal o As Object, ByVal name As String) As T
+        Dim owner As Type = o.GetType()
+        While owner.GetField(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance) Is Nothing
+            owner = owner.BaseType
+        End While
+        Return CType(owner.GetField(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(o), T)
+    End Function
+
+    ''' <summary>Lets pending window messages run (paints, layout).</summary>
+    Public Sub Pump(Optional ByVal ms As Integer = 300)
+        Dim until As DateTime = DateTime.Now.AddMilliseconds(ms)
+        While DateTime.Now < until
+            Application.DoEvents()
+            Thread.Sleep(20)
+        End While
+    End Sub
+End Module
+
+''' <summary>
+''' Answers the modal dialogs a call opens, in order: each step waits for a visible form of its kind, then acts on it
+''' (sets fields, clicks a button). Message boxes are answered with a DialogResult and their text is recorded.
+''' </summary>
+Public Class DialogScript
+    Implements IDisposable
+
+    Private Class [Step]
+        Public Match As Func(Of Form, Boolean)
+        Public Act As Action(Of Form)
+    End Class
+
+    Private ReadOnly m_Steps As New Queue(Of [Step])
+    Private ReadOnly m_Timer As New System.Windows.Forms.Timer
+    Private ReadOnly m_Done As New HashSet(Of Form)
+    Public ReadOnly Messages As New List(Of String)
+
+    Public Sub New()
+        m_Timer.Interval = 100
+        AddHandler m_Timer.Tick, AddressOf OnTick
+        m_Timer.Start()
+    End Sub
+
+    Public Function [On](Of T As Form)(ByVal act As Action(Of T)) As DialogScript
+        m_Steps.Enqueue(New [Step] With {.Match = Function(f) TypeOf f Is T, .Act = Sub(f) act(CType(f, T))})
+        Return Me
+    End Function
+
+    ''' <summary>A message box (or the file dialog of Mono, a plain Form) answered with result.</summary>
+    Public Function Answer(ByVal result As DialogResult) As DialogScript
+        m_Steps.Enqueue(New [Step] With {.Match = AddressOf IsMessageBox, .Act = Sub(f) Press(f, result)})
+        Return Me
+    End Function
+
+    ''' <summary>Mono's file dialog: types the file name and presses Open/Save.</summary>
+    Public Function FileName(ByVal path As String) As DialogScript
+        m_Steps.Enqueue(New [Step] With {.Match = Function(f) f.GetType().Name = "DialogForm" AndAlso TypeOf Field(Of Object)(f, "owner") Is FileDialog,
+                                         .Act = Sub(f)
+                                                    Dim d As Object = Field(Of Object)(f, "owner")
+                                                    Field(Of ComboBox)(d, "fileNameComboBox").Text = path
+                                                    Field(Of Button)(d, "openSaveButton").PerformClick()
+                                                End Sub})
+        Return Me
+    End Function
+
+    Public ReadOnly Property Pending() As Integer
+        Get
+            Return m_Steps.Count
+        End Get
+    End Property
+
+    Private Shared Function IsMessageBox(ByVal f As Form) As Boolean
+        Return f.GetType().Name = "MessageBoxForm"
+    End Function
+
+    Private Sub Press(ByVal f As Form, ByVal result As DialogResult)
+        Messages.Add(Field(Of String)(f, "msgbox_text"))
+        For Each b As Button In Field(Of Button())(f, "buttons")
+            If b IsNot Nothing AndAlso b.DialogResult = result Then
+                b.PerformClick()
+                Exit Sub
+            End If
+        Next
+        f.DialogResult = result
+    End Sub
+
+    Private Sub OnTick(ByVal sender As Object, ByVal e As EventArgs)
+        If m_Steps.Count = 0 Then Exit Sub
+        Dim head As [Step] = m_Steps.Peek()
+        For i As Integer = Application.OpenForms.Count - 1 To 0 Step -1
+            Dim f As Form = Application.OpenForms(i)
+            If f.Visible AndAlso Not m_Done.Contains(f) AndAlso head.Match(f) Then
+                m_Steps.Dequeue()
+                m_Done.Add(f)
+                head.Act(f)
+                Exit Sub
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_Timer.Stop()
+        m_Timer.Dispose()
+    End Sub
+End Class
