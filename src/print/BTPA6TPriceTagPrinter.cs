@@ -35,17 +35,8 @@ namespace print
         public bool Print(string printerName, string message, string pageWidth, string pageHeight)
         {
             this.message = message;
-            PrintDocument pd = new PrintDocument();
-            pd.DocumentName = "BTPA6TPriceTag";
-            pd.PrinterSettings.PrinterName = printerName;
-            int width = (int)(double.Parse(pageWidth) / 25.4 * 100);
-            int height = (int)(double.Parse(pageHeight) / 25.4 * 100);
-            pd.DefaultPageSettings.PaperSize = new PaperSize("PriceTag", width, height);
-            pd.DefaultPageSettings.Margins = new Margins(0, 0, 0, 0);
-            pd.PrintController = new StandardPrintController();
-            pd.PrintPage += new PrintPageEventHandler(pd_PrintPage);
             Logger.WriteLine("BTPA6T打印价签：" + printerName + " " + message);
-            pd.Print();
+            PriceTagPrinter.PrintPage(printerName, pageWidth, pageHeight, new PrintPageEventHandler(pd_PrintPage));
             return true;
         }
 

@@ -39,16 +39,9 @@ namespace print
             this.str = str;
             this.code = code;
             this.qrCode = qrCode;
-            PrintDocument pd = new PrintDocument();
-            pd.DocumentName = "LabelPrice";
-            pd.PrinterSettings.PrinterName = printerName;
-            //100 x 45 毫米
-            pd.DefaultPageSettings.PaperSize = new PaperSize("Label", 394, 177);
-            pd.DefaultPageSettings.Margins = new Margins(0, 0, 0, 0);
-            pd.PrintController = new StandardPrintController();
-            pd.PrintPage += new PrintPageEventHandler(pd_PrintPage);
             Logger.WriteLine("打印标签：" + printerName + " " + str);
-            pd.Print();
+            //100 x 45 毫米
+            PriceTagPrinter.PrintPage(printerName, "100", "45", new PrintPageEventHandler(pd_PrintPage));
             return true;
         }
 

@@ -1,9 +1,10 @@
 /*
  * The customer display on a second screen, through one shared instance created on first use.
  * ShowOnSecondaryScreen opens a borderless window filling the second screen (the first when there
- * is only one) on its own UI thread and shows the page address; RefreshSecondaryScreen either
- * moves the window to a new address (type "false", the navigation result) or shows the data sent
- * (any other type, e.g. "result"); CloseSecondaryScreen closes the window.
+ * is only one) on a UI thread of its own, started once, and shows the page address;
+ * RefreshSecondaryScreen either moves the window to a new address (type "false", the navigation
+ * result) or shows the data sent (any other type, e.g. "result"); CloseSecondaryScreen closes the
+ * window.
  */
 using System;
 using System.Drawing;
@@ -36,6 +37,32 @@ namespace print
         private Form screenForm;
         private Label lblUrl;
         private Label lblMessage;
+        //界面线程上的控件，用于把调用转到界面线程
+        private Control uiInvoker;
+
+        /// <summary>
+        /// 启动界面线程(只启动一次，一直运行消息循环)
+        /// </summary>
+        private Control UiInvoker()
+        {
+            if (uiInvoker == null)
+            {
+                ManualResetEvent ready = new ManualResetEvent(false);
+                Thread thread = new Thread(() =>
+                {
+                    Control invoker = new Control();
+                    IntPtr handle = invoker.Handle;
+                    uiInvoker = invoker;
+                    ready.Set();
+                    Application.Run();
+                });
+                thread.IsBackground = true;
+                thread.SetApartmentState(ApartmentState.STA);
+                thread.Start();
+                ready.WaitOne();
+            }
+            return uiInvoker;
+        }
 
         /// <summary>
         /// 在第二块屏幕显示
@@ -48,8 +75,7 @@ namespace print
                 RefreshSecondaryScreen("false", url);
                 return;
             }
-            ManualResetEvent shown = new ManualResetEvent(false);
-            Thread thread = new Thread(() =>
+            UiInvoker().Invoke((MethodInvoker)delegate
             {
                 Screen[] screens = Screen.AllScreens;
                 Screen screen = screens.Length > 1 ? screens[1] : screens[0];
@@ -63,14 +89,9 @@ namespace print
                 lblMessage = new Label { Dock = DockStyle.Fill, Font = new Font(FontFamily.GenericSansSerif, 24, FontStyle.Bold), TextAlign = ContentAlignment.MiddleCenter };
                 form.Controls.Add(lblMessage);
                 form.Controls.Add(lblUrl);
-                form.Shown += (s, e) => shown.Set();
                 screenForm = form;
-                Application.Run(form);
+                form.Show();
             });
-            thread.IsBackground = true;
-            thread.SetApartmentState(ApartmentState.STA);
-            thread.Start();
-            shown.WaitOne(10000);
         }
 
         /// <summary>

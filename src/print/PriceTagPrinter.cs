@@ -29,18 +29,30 @@ namespace print
         {
             this.name = name;
             this.price = price;
+            Logger.WriteLine("打印价签：" + name + " " + price);
+            PrintPage(null, pageWidth, pageHeight, new PrintPageEventHandler(pd_PrintPage));
+            return true;
+        }
+
+        /// <summary>
+        /// 在打印机上打印一页价签(打印机名称为null时用默认打印机)，纸张宽高为毫米，无边距
+        /// </summary>
+        internal static void PrintPage(string printerName, string pageWidth, string pageHeight, PrintPageEventHandler printPage)
+        {
             PrintDocument pd = new PrintDocument();
             pd.DocumentName = "PriceTag";
+            if (printerName != null)
+            {
+                pd.PrinterSettings.PrinterName = printerName;
+            }
             //毫米换算为百分之一英寸
             int width = (int)(double.Parse(pageWidth) / 25.4 * 100);
             int height = (int)(double.Parse(pageHeight) / 25.4 * 100);
             pd.DefaultPageSettings.PaperSize = new PaperSize("PriceTag", width, height);
             pd.DefaultPageSettings.Margins = new Margins(0, 0, 0, 0);
             pd.PrintController = new StandardPrintController();
-            pd.PrintPage += new PrintPageEventHandler(pd_PrintPage);
-            Logger.WriteLine("打印价签：" + name + " " + price);
+            pd.PrintPage += printPage;
             pd.Print();
-            return true;
         }
 
         private void pd_PrintPage(object sender, PrintPageEventArgs e)

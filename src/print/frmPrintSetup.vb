@@ -442,15 +442,15 @@ Public Class frmPrintSetup
     End Sub
 
     Private Sub rdoMapPageLandscape_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdoMapPageLandscape.Click
-        If rdoMapPagePortrait.Checked = True Then
-            PageViewCtl.PageLayout.Page.Orientation = 1
+        If rdoMapPageLandscape.Checked = True Then
+            PageViewCtl.PageLayout.Page.Orientation = 2
         End If
     End Sub
 
 
     Private Sub rdoMapPagePortrait_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdoMapPagePortrait.Click
-        If rdoMapPageLandscape.Checked = True Then
-            PageViewCtl.PageLayout.Page.Orientation = 2
+        If rdoMapPagePortrait.Checked = True Then
+            PageViewCtl.PageLayout.Page.Orientation = 1
         End If
     End Sub
 

@@ -232,19 +232,20 @@ Namespace ESRI.ArcGIS.Controls
 
         Private Sub PrintOnePage(ByVal sender As Object, ByVal e As PrintPageEventArgs)
             Dim g As Graphics = e.Graphics
-            g.PageUnit = GraphicsUnit.Display
+            ' Drawn in points: fonts and lines then come out at their size on every print surface.
+            g.PageUnit = GraphicsUnit.Point
             Dim ipu As Double = UnitConvert.InchesPerUnit(m_Layout.Page.Units)
             Dim t As New DisplayTransformation
-            t.Resolution = 100
+            t.Resolution = 72
             t.UnitsPerInch = 1 / ipu
-            Dim bounds As RectangleF = e.PageBounds
+            Dim bounds As New RectangleF(e.PageBounds.X * 0.72F, e.PageBounds.Y * 0.72F, e.PageBounds.Width * 0.72F, e.PageBounds.Height * 0.72F)
             If m_Layout.Page.PageToPrinterMapping = esriPageToPrinterMapping.esriPageMappingScale Then
                 t.Fit(m_Layout.FullExtent, bounds)
             Else
                 Dim w As Double, h As Double
                 m_Layout.Page.QuerySize(w, h)
-                ' One page unit is 100 * ipu hundredths of an inch; the page's top-left is the paper's.
-                t.Scale = 100 * ipu
+                ' One page unit is 72 * ipu points; the page's top-left is the paper's.
+                t.Scale = 72 * ipu
                 t.OriginX = 0
                 t.OriginY = h
             End If

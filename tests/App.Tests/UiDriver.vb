@@ -1,14 +1,36 @@
 Imports System.Reflection
 Imports System.Runtime.ExceptionServices
 Imports System.Threading
+Imports System.Threading.Tasks
+Imports System.Runtime.CompilerServices
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Runs a test body on its own STA thread (WinForms under Mono keeps controls on the thread that made them).
+''' Runs each UI test in a child process, `mono App.Tests.exe <test name>`, started from the test output folder: the
+''' print module finds its Templates beside Application.StartupPath, which in the test host is the SDK's folder.
+''' The child runs the same test method, whose body then runs on an STA thread there.
 ''' </summary>
 Public Module Ui
-    Public Sub Run(ByVal body As Action)
+    Private m_IsChild As Boolean
+
+    Public Sub Main(ByVal args() As String)
+        m_IsChild = True
+        Try
+            Dim test As MethodInfo = GetType(PrintJobTests).GetMethod(args(0))
+            test.Invoke(Activator.CreateInstance(GetType(PrintJobTests)), Nothing)
+            Environment.Exit(0)
+        Catch ex As Exception
+            Console.WriteLine(If(ex.InnerException, ex).ToString())
+            Environment.Exit(1)
+        End Try
+    End Sub
+
+    Public Sub Run(ByVal body As Action, <CallerMemberName> Optional ByVal testName As String = "")
+        If Not m_IsChild Then
+            RunChild(testName)
+            Exit Sub
+        End If
         Dim failure As Exception = Nothing
         Dim t As New Thread(Sub()
                                 Try
@@ -17,10 +39,28 @@ Public Module Ui
                                     failure = ex
                                 End Try
                             End Sub)
+        t.IsBackground = True
         t.SetApartmentState(ApartmentState.STA)
         t.Start()
-        If Not t.Join(TimeSpan.FromSeconds(120)) Then Throw New TimeoutException("UI test did not finish")
+        If Not t.Join(TimeSpan.FromSeconds(90)) Then Throw New TimeoutException("UI test did not finish (a dialog left open?)")
         If failure IsNot Nothing Then ExceptionDispatchInfo.Capture(failure).Throw()
+    End Sub
+
+    Private Sub RunChild(ByVal testName As String)
+        Dim exe As String = GetType(Ui).Assembly.Location
+        Dim psi As New ProcessStartInfo("mono", """" & exe & """ " & testName)
+        psi.UseShellExecute = False
+        psi.RedirectStandardOutput = True
+        psi.WorkingDirectory = Path.GetDirectoryName(exe)
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        Using p As Process = Process.Start(psi)
+            Dim output As Task(Of String) = p.StandardOutput.ReadToEndAsync()
+            If Not p.WaitForExit(120000) Then
+                p.Kill()
+                Assert.Fail("timed out: " & output.Result)
+            End If
+            If p.ExitCode <> 0 Then Assert.Fail(output.Result)
+        End Using
     End Sub
 
     ''' <summary>A control of a form, by its designer name.</summary>

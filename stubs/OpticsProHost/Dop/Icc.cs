@@ -10,6 +10,9 @@ using System.Linq;
 using System.Runtime.Serialization;
 using System.Text;
 using System.Xml;
+using System.Windows;
+
+using Microsoft.Win32;
 
 using Dop.Correction.ICC.IccProfiles;
 
@@ -100,18 +103,6 @@ namespace Dop.Correction.ICC.IccProfiles
                 if (!list.Contains(profile))
                 {
                     list.Add(profile);
-                    Save(list);
-                }
-            }
-        }
-
-        public void Remove(T profile)
-        {
-            lock (sync)
-            {
-                var list = Load();
-                if (list.Remove(profile))
-                {
                     Save(list);
                 }
             }
@@ -222,12 +213,24 @@ namespace Dop.Correction.ICC.ViewModel
             }
         }
 
+        /// <summary>
+        /// Selecting the Empty ("...") entry asks for a profile file first; a valid file is added
+        /// and selected instead, otherwise Empty stays selected.
+        /// </summary>
         public T SelectedIccProfile
         {
             get { return selectedIccProfile; }
             set
             {
-                if (Equals(value, selectedIccProfile) && !Equals(value, empty))
+                if (Equals(value, empty))
+                {
+                    var filepath = AskForProfileFile();
+                    if (filepath != null && AddIccProfile(filepath))
+                    {
+                        return;
+                    }
+                }
+                else if (Equals(value, selectedIccProfile))
                 {
                     return;
                 }
@@ -253,6 +256,11 @@ namespace Dop.Correction.ICC.ViewModel
             if (string.IsNullOrEmpty(filepath) || !File.Exists(filepath) || (validating != null && !validating(filepath, out message)))
             {
                 ErrorMessage = message;
+                if (!string.IsNullOrEmpty(message))
+                {
+                    MessageBox.Show(message, Path.GetFileName(filepath), MessageBoxButton.OK, MessageBoxImage.Warning);
+                }
+
                 return false;
             }
 
@@ -266,6 +274,16 @@ namespace Dop.Correction.ICC.ViewModel
 
             SelectedIccProfile = AvailableIccProfiles.First(p => p.Equals(profile));
             return true;
+        }
+
+        private static string AskForProfileFile()
+        {
+            var dialog = new OpenFileDialog
+            {
+                Filter = "ICC profiles (*.icc;*.icm)|*.icc;*.icm|All files (*.*)|*.*",
+                CheckFileExists = true
+            };
+            return dialog.ShowDialog() == true ? dialog.FileName : null;
         }
     }
 }

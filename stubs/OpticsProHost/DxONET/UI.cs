@@ -9,11 +9,6 @@ namespace DxONET.UI
 {
     public class RotationHelper : SingletonProviderBase<RotationHelper>
     {
-        public ImageRotation RotateClockwise(ImageRotation rotation)
-        {
-            return FromQuarterTurns(ToQuarterTurns(rotation) + 1);
-        }
-
         public ImageRotation RotateCounterClockwise(ImageRotation rotation)
         {
             return FromQuarterTurns(ToQuarterTurns(rotation) + 3);
