@@ -809,7 +809,7 @@ Namespace Print
             Try
                 Dim pSaveDialog As New SaveFileDialog
                 pSaveDialog.Title = "另存打印模板为..."
-                pSaveDialog.Filter = "打印模板文件(*.xmd)|*.xmd"
+                pSaveDialog.Filter = "打印模板文件(*.mxt)|*.mxt"
                 pSaveDialog.ShowDialog()
                 Dim stFile As String = pSaveDialog.FileName
                 If stFile = "" Then Exit Sub

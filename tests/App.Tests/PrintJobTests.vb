@@ -74,6 +74,7 @@ Public Class PrintJobTests
 
     Private Shared Sub Finish(ByVal view As FrmPrintView, ByVal script As DialogScript)
         Pump()
+        Assert.Equal("", String.Join(vbLf, script.Errors))
         Assert.Equal(0, script.Pending)
         view.Close()
         script.Dispose()
@@ -136,22 +137,21 @@ Public Class PrintJobTests
                    Dim script As DialogScript = SelectScale(New DialogScript)
                    Dim view As FrmPrintView = OpenView(script)
                    Layout(view).Printer.Paper.PrinterName = "PDF"
-                   Dim before As Integer = CompletedPdfJobs()
+                   Dim started As DateTime = DateTime.Now.AddSeconds(-1)
                    Press(view, "Print")
                    Dim until As DateTime = DateTime.Now.AddSeconds(30)
-                   While CompletedPdfJobs() = before AndAlso DateTime.Now < until
+                   While NewPdfFiles(started).Count = 0 AndAlso DateTime.Now < until
                        Pump(500)
                    End While
-                   Assert.Equal(before + 1, CompletedPdfJobs())
+                   Assert.NotEmpty(NewPdfFiles(started))
                    Finish(view, script)
                End Sub)
     End Sub
 
-    Private Shared Function CompletedPdfJobs() As Integer
-        Dim p As Process = Process.Start(New ProcessStartInfo("lpstat", "-W completed -o PDF") With {.RedirectStandardOutput = True, .UseShellExecute = False})
-        Dim output As String = p.StandardOutput.ReadToEnd()
-        p.WaitForExit()
-        Return output.Split({ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries).Length
+    ''' <summary>PDF files cups-pdf wrote since a moment: in the job owner's ~/PDF, or ANONYMOUS for anonymous jobs.</summary>
+    Private Shared Function NewPdfFiles(ByVal since As DateTime) As List(Of String)
+        Dim dirs() As String = {Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF"), "/var/spool/cups-pdf/ANONYMOUS"}
+        Return dirs.Where(AddressOf Directory.Exists).SelectMany(Function(d) Directory.GetFiles(d, "*.pdf")).Where(Function(f) File.GetLastWriteTime(f) >= since).ToList()
     End Function
 
     <Fact>
@@ -215,6 +215,7 @@ Public Class PrintJobTests
     Public Sub Templates_ListAddDeleteAndChoose()
         Ui.Run(Sub()
                    Dim source As String = Path.Combine(Path.GetTempPath(), "测试模板.mxt")
+                   File.Delete(Templates("Custom", "测试模板.mxt"))
                    File.Copy(Templates("default.mxt"), source, True)
                    Dim general As New List(Of String), customAfterAdd As New List(Of String), customAfterDelete As New List(Of String)
                    Dim chosen As String = Nothing
@@ -231,7 +232,9 @@ Public Class PrintJobTests
                                                       customAfterAdd.AddRange(Ctl(Of ListBox)(f, "lstCustom").Items.Cast(Of String)())
                                                       tabs.SelectedIndex = 1
                                                       Ctl(Of ListBox)(f, "lstCustom").SelectedItem = "测试模板.mxt"
-                                                      Field(Of ToolStripMenuItem)(f, "删除模板ToolStripMenuItem").PerformClick()
+                                                      Dim menu As ContextMenuStrip = Ctl(Of ListBox)(f, "lstCustom").ContextMenuStrip
+                                                      menu.Show(Ctl(Of ListBox)(f, "lstCustom"), New Drawing.Point(5, 5))
+                                                      menu.Items(0).PerformClick()
                                                       customAfterDelete.AddRange(Ctl(Of ListBox)(f, "lstCustom").Items.Cast(Of String)())
                                                       tabs.SelectedIndex = 0
                                                       Dim lst As ListBox = Ctl(Of ListBox)(f, "lstGeneral")
@@ -241,6 +244,7 @@ Public Class PrintJobTests
                                                   End Sub)
                    script.Answer(DialogResult.OK).Answer(DialogResult.No).Answer(DialogResult.Yes)
                    Dim view As FrmPrintView = OpenView(script)
+                   Assert.Equal("", String.Join(vbLf, script.Errors))
                    Assert.NotEmpty(general)
                    Assert.Contains("测试模板.mxt", customAfterAdd)
                    Assert.DoesNotContain("测试模板.mxt", customAfterDelete)
@@ -263,7 +267,7 @@ Public Class PrintJobTests
 
                    mgr.NewTemplate()
                    Assert.Contains("1:500", Texts(Layout(view)))
-                   script.FileName(target).Answer(DialogResult.OK)
+                   script.FileName(Path.ChangeExtension(target, Nothing)).Answer(DialogResult.OK)
                    mgr.SaveAsTemplate()
                    Assert.True(Layout(view).CheckMxFile(target))
                    Assert.Equal(Path.GetFullPath(target), Path.GetFullPath(mgr.MapDocument.DocumentFilename))

@@ -47,20 +47,26 @@ Public Module Ui
     End Sub
 
     Private Sub RunChild(ByVal testName As String)
-        Dim exe As String = GetType(Ui).Assembly.Location
+        ' CodeBase: the test runner may run a shadow copy of this assembly.
+        Dim exe As String = New Uri(GetType(Ui).Assembly.CodeBase).LocalPath
         Dim psi As New ProcessStartInfo("mono", """" & exe & """ " & testName)
         psi.UseShellExecute = False
         psi.RedirectStandardOutput = True
         psi.WorkingDirectory = Path.GetDirectoryName(exe)
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        Using p As Process = Process.Start(psi)
-            Dim output As Task(Of String) = p.StandardOutput.ReadToEndAsync()
-            If Not p.WaitForExit(120000) Then
-                p.Kill()
-                Assert.Fail("timed out: " & output.Result)
-            End If
-            If p.ExitCode <> 0 Then Assert.Fail(output.Result)
-        End Using
+        For attempt As Integer = 1 To 2
+            Using p As Process = Process.Start(psi)
+                Dim output As Task(Of String) = p.StandardOutput.ReadToEndAsync()
+                If Not p.WaitForExit(120000) Then
+                    p.Kill()
+                    Assert.Fail("timed out: " & output.Result)
+                End If
+                If p.ExitCode = 0 Then Exit Sub
+                ' A display that refused the connection (another xvfb-run starting) is tried once more.
+                If attempt = 1 AndAlso output.Result.Contains("Could not open display") Then Continue For
+                Assert.Fail(output.Result)
+            End Using
+        Next
     End Sub
 
     ''' <summary>A control of a form, by its designer name.</summary>
@@ -68,7 +74,7 @@ Public Module Ui
         Return CType(f.Controls.Find(name, True)(0), T)
     End Function
 
-    ''' <summary>A private field of a form (components such as menu items that are not controls).</summary>
+    ''' <summary>A field, also a private one of a base class (the print view's manager, Mono's dialog parts).</summary>
     Public Function Field(Of T)(ByVal o As Object, ByVal name As String) As T
         Dim owner As Type = o.GetType()
         While owner.GetField(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance) Is Nothing
@@ -100,30 +106,33 @@ Public Class DialogScript
     End Class
 
     Private ReadOnly m_Steps As New Queue(Of [Step])
-    Private ReadOnly m_Timer As New System.Windows.Forms.Timer
     Private ReadOnly m_Done As New HashSet(Of Form)
+    Private ReadOnly m_Poller As Thread
+    Private m_Stopped As Boolean
     Public ReadOnly Messages As New List(Of String)
 
+    ''' <summary>A background thread watches the open forms and hands each step to the UI thread (BeginInvoke), so a
+    ''' step may itself open further modal dialogs that later steps answer.</summary>
     Public Sub New()
-        m_Timer.Interval = 100
-        AddHandler m_Timer.Tick, AddressOf OnTick
-        m_Timer.Start()
+        m_Poller = New Thread(AddressOf Poll)
+        m_Poller.IsBackground = True
+        m_Poller.Start()
     End Sub
 
     Public Function [On](Of T As Form)(ByVal act As Action(Of T)) As DialogScript
-        m_Steps.Enqueue(New [Step] With {.Match = Function(f) TypeOf f Is T, .Act = Sub(f) act(CType(f, T))})
+        Enqueue(New [Step] With {.Match = Function(f) TypeOf f Is T, .Act = Sub(f) act(CType(f, T))})
         Return Me
     End Function
 
     ''' <summary>A message box (or the file dialog of Mono, a plain Form) answered with result.</summary>
     Public Function Answer(ByVal result As DialogResult) As DialogScript
-        m_Steps.Enqueue(New [Step] With {.Match = AddressOf IsMessageBox, .Act = Sub(f) Press(f, result)})
+        Enqueue(New [Step] With {.Match = AddressOf IsMessageBox, .Act = Sub(f) Press(f, result)})
         Return Me
     End Function
 
     ''' <summary>Mono's file dialog: types the file name and presses Open/Save.</summary>
     Public Function FileName(ByVal path As String) As DialogScript
-        m_Steps.Enqueue(New [Step] With {.Match = Function(f) f.GetType().Name = "DialogForm" AndAlso TypeOf Field(Of Object)(f, "owner") Is FileDialog,
+        Enqueue(New [Step] With {.Match = Function(f) f.GetType().Name = "DialogForm" AndAlso TypeOf Field(Of Object)(f, "owner") Is FileDialog,
                                          .Act = Sub(f)
                                                     Dim d As Object = Field(Of Object)(f, "owner")
                                                     Field(Of ComboBox)(d, "fileNameComboBox").Text = path
@@ -134,7 +143,9 @@ Public Class DialogScript
 
     Public ReadOnly Property Pending() As Integer
         Get
-            Return m_Steps.Count
+            SyncLock m_Steps
+                Return m_Steps.Count
+            End SyncLock
         End Get
     End Property
 
@@ -153,22 +164,46 @@ Public Class DialogScript
         f.DialogResult = result
     End Sub
 
-    Private Sub OnTick(ByVal sender As Object, ByVal e As EventArgs)
-        If m_Steps.Count = 0 Then Exit Sub
-        Dim head As [Step] = m_Steps.Peek()
-        For i As Integer = Application.OpenForms.Count - 1 To 0 Step -1
-            Dim f As Form = Application.OpenForms(i)
-            If f.Visible AndAlso Not m_Done.Contains(f) AndAlso head.Match(f) Then
-                m_Steps.Dequeue()
-                m_Done.Add(f)
-                head.Act(f)
-                Exit Sub
-            End If
-        Next
+    Public ReadOnly Errors As New List(Of String)
+
+    Private Sub Perform(ByVal s As [Step], ByVal f As Form)
+        Try
+            s.Act(f)
+        Catch ex As Exception
+            Errors.Add(ex.ToString())
+            Console.WriteLine(ex.ToString())
+            f.Close()
+        End Try
+    End Sub
+
+    Private Sub Enqueue(ByVal s As [Step])
+        SyncLock m_Steps
+            m_Steps.Enqueue(s)
+        End SyncLock
+    End Sub
+
+    Private Sub Poll()
+        While Not m_Stopped
+            Thread.Sleep(150)
+            SyncLock m_Steps
+                If m_Steps.Count = 0 Then Continue While
+                Dim head As [Step] = m_Steps.Peek()
+                Dim forms As Form() = Application.OpenForms.Cast(Of Form)().ToArray()
+                For i As Integer = forms.Length - 1 To 0 Step -1
+                    Dim f As Form = forms(i)
+                    If f.IsHandleCreated AndAlso f.Visible AndAlso Not m_Done.Contains(f) AndAlso head.Match(f) Then
+                        m_Steps.Dequeue()
+                        m_Done.Add(f)
+                        Dim target As Form = f
+                        f.BeginInvoke(New Action(Sub() Perform(head, target)))
+                        Exit For
+                    End If
+                Next
+            End SyncLock
+        End While
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        m_Timer.Stop()
-        m_Timer.Dispose()
+        m_Stopped = True
     End Sub
 End Class

@@ -164,8 +164,12 @@ namespace Dop.Export.Common
             {
                 if (!string.IsNullOrEmpty(filePath) && File.Exists(filePath))
                 {
-                    var frame = BitmapFrame.Create(new Uri(Path.GetFullPath(filePath)), BitmapCreateOptions.DelayCreation, BitmapCacheOption.None);
-                    loadedRotation = (ImageRotation)(90 * Dop.Processing.ImageFiles.ReadExifQuarterTurns(frame));
+                    using (var stream = new FileStream(filePath, FileMode.Open, FileAccess.Read, FileShare.Read))
+                    {
+                        var decoder = BitmapDecoder.Create(stream, BitmapCreateOptions.DelayCreation, BitmapCacheOption.None);
+                        loadedRotation = (ImageRotation)(90 * Dop.Processing.ImageFiles.ReadExifQuarterTurns(decoder.Frames[0]));
+                    }
+
                     var image = new BitmapImage();
                     image.BeginInit();
                     image.CacheOption = BitmapCacheOption.OnLoad;

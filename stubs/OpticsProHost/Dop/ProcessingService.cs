@@ -60,6 +60,8 @@ namespace Dop.Processing
                 throw new ArgumentNullException("item");
             }
 
+            // Told first, so the worker's later statuses cannot be overtaken by this one.
+            item.NotifyStatus(ProcessingItemStatus.Queued);
             lock (sync)
             {
                 queue.Add(new QueuedItem(item, priority, sequence++));
@@ -72,8 +74,6 @@ namespace Dop.Processing
 
                 Monitor.PulseAll(sync);
             }
-
-            item.NotifyStatus(ProcessingItemStatus.Queued);
         }
 
         /// <summary>

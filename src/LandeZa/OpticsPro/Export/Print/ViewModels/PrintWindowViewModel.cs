@@ -153,7 +153,8 @@ namespace LandeZa.OpticsPro.Export.Print.ViewModels
                 IPrintSessionExporter printSessionExporter = printService.CreatePrintSessionExporter(printSession);
                 IsEnabled = false;
                 CloseDialog(true);
-                printSessionExporter.Print();
+                // Print blocks until the job completes, and the writer needs the UI dispatcher.
+                System.Threading.Tasks.Task.Run(() => printSessionExporter.Print());
             }
         }
 
