@@ -7,7 +7,6 @@
  */
 using System;
 using System.Runtime.InteropServices;
-using System.Threading;
 using Print;
 
 namespace print
@@ -72,15 +71,7 @@ namespace print
             string content = (string)input;
             OpenPrinter();
             ScaleReceipt.PrintLines(content, false, PrintText);
-
-            //多留几行，不然不够
-            for (int i = 0; i < 8; i++)
-            {
-                PrintText("       \r\n", 10);
-            }
-            Thread.Sleep(300);
-            CutPaper();
-            ClosePrinterEx();
+            ScaleReceipt.Finish(PrintText, CutPaper, ClosePrinterEx);
             return true;
         }
 

@@ -7,7 +7,6 @@
 using System;
 using System.IO;
 using System.Runtime.InteropServices;
-using System.Threading;
 using Print;
 
 namespace print
@@ -47,27 +46,13 @@ namespace print
         private Hisence() { }
 
         /// <summary>
-        /// 多留几行，切纸并关闭打印机
-        /// </summary>
-        private void finishPrint()
-        {
-            for (int i = 0; i < 8; i++)
-            {
-                PrintText("       \r\n", 10);
-            }
-            Thread.Sleep(300);
-            CutPaper();
-            ClosePrinterEx();
-        }
-
-        /// <summary>
         /// 普通打印
         /// </summary>
         public Boolean PrintLine(string input)
         {
             OpenPrinter();
             ScaleReceipt.PrintLines(input, false, PrintText);
-            finishPrint();
+            ScaleReceipt.Finish(PrintText, CutPaper, ClosePrinterEx);
             return true;
         }
 
@@ -82,7 +67,7 @@ namespace print
 
             OpenPrinter();
             ScaleReceipt.PrintLinesAndCode(str, tail, path, PrintText, PrintBitmap);
-            finishPrint();
+            ScaleReceipt.Finish(PrintText, CutPaper, ClosePrinterEx);
             return true;
         }
 

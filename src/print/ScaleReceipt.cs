@@ -4,6 +4,7 @@
  * decode), sending the lines of a "size^text@size^text" receipt, and writing a QR code bitmap.
  */
 using System;
+using System.Threading;
 using System.Drawing;
 using System.Web.Script.Serialization;
 using Print;
@@ -98,6 +99,20 @@ namespace print
             {
                 PrintLines(tail, true, printText);
             }
+        }
+
+        /// <summary>
+        /// 多留几行，切纸并关闭打印机: eight blank lines, a short pause, a cut and a close.
+        /// </summary>
+        internal static void Finish(Func<string, int, int> printText, Func<int> cutPaper, Func<int> closePrinter)
+        {
+            for (int i = 0; i < 8; i++)
+            {
+                printText("       \r\n", 10);
+            }
+            Thread.Sleep(300);
+            cutPaper();
+            closePrinter();
         }
 
         /// <summary>

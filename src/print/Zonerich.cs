@@ -68,20 +68,6 @@ namespace print
         }
 
         /// <summary>
-        /// 多留几行，切纸并关闭打印机
-        /// </summary>
-        private void finishPrint()
-        {
-            for (int i = 0; i < 8; i++)
-            {
-                PrintText("       \r\n", 10);
-            }
-            Thread.Sleep(300);
-            CutPaper();
-            ClosePrinterEx();
-        }
-
-        /// <summary>
         /// 普通打印: input is the "size^text@..." string; any other type throws InvalidCastException.
         /// </summary>
         public Boolean PrintLine(object input)
@@ -89,7 +75,7 @@ namespace print
             string content = (string)input;
             OpenPrinter();
             ScaleReceipt.PrintLines(content, false, PrintText);
-            finishPrint();
+            ScaleReceipt.Finish(PrintText, CutPaper, ClosePrinterEx);
             return true;
         }
 
@@ -103,7 +89,7 @@ namespace print
             Thread.Sleep(300);
             OpenPrinter();
             ScaleReceipt.PrintLinesAndCode(str, tail, path, PrintText, PrintBitmap);
-            finishPrint();
+            ScaleReceipt.Finish(PrintText, CutPaper, ClosePrinterEx);
             return true;
         }
 
@@ -116,7 +102,7 @@ namespace print
             ImagePrint img = new ImagePrint();
             string path = img.getPrintImageForFENTAREL(pageWidth, message, false, 7, 0.0, 30, FontStyle.Bold);
             PrintBitmap(path);
-            finishPrint();
+            ScaleReceipt.Finish(PrintText, CutPaper, ClosePrinterEx);
             return true;
         }
 
