@@ -1,9 +1,10 @@
 /*
  * Does the Node.js host's part for the bridge, the way edge-js does it: loads print.dll, makes a
  * print.Print and calls the public method named on the command line with the argument given after
- * it, awaits the Task<object> and prints the reply. An argument that is a JSON array is passed as
- * object[] with its elements as JS values arrive (strings as string, integers as int, other numbers
- * as double, booleans as bool, arrays as object[]); any other argument is passed as a string.
+ * it (always one argument, null when none is given), awaits the Task<object> and prints the reply.
+ * An argument that is a JSON array is passed as object[] with its elements as JS values arrive
+ * (strings as string, integers as int, other numbers as double, booleans as bool, arrays as
+ * object[]); any other argument is passed as a string.
  * Several calls may follow one another on the command line; with no method named, calls are read
  * from standard input, one "Method [argument]" per line. The verb FormOpcionesImpresion opens the
  * print options dialog over a form that implements IOpcionesImpresion.
@@ -61,8 +62,7 @@ static class Program
             Console.WriteLine("no such method");
             return;
         }
-        object[] parameters = method.GetParameters().Length == 0 ? new object[0] : new object[] { ToHostValue(argument ?? "") };
-        object reply = ((Task<object>)method.Invoke(handler, parameters)).GetAwaiter().GetResult();
+        object reply = ((Task<object>)method.Invoke(handler, new object[] { argument == null ? null : ToHostValue(argument) })).GetAwaiter().GetResult();
         Console.WriteLine(reply as string ?? JsonConvert.SerializeObject(reply));
     }
 

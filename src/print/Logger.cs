@@ -24,7 +24,7 @@ namespace Print
         {
             try
             {
-                string dir = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "log");
+                string dir = Path.Combine(Path.GetDirectoryName(typeof(Logger).Assembly.Location), "log");
                 string file = Path.Combine(dir, DateTime.Now.ToString("yyyyMMdd") + ".log");
                 lock (locker)
                 {

@@ -303,10 +303,10 @@ namespace print {
         /// 关闭第二块屏幕
         /// </summary>
         /// <returns></returns>
-        public async Task<object> CloseSecondaryScreen()
+        public async Task<object> CloseSecondaryScreen(object input)
         {
-            // Takes no argument. It closes whatever ShowOnSecondaryScreen opened on the shared
-            // MutliScreen.Instance.
+            // The host's argument is not used. It closes whatever ShowOnSecondaryScreen opened on
+            // the shared MutliScreen.Instance.
             return await closeSecondaryScreenAsync();
         }
 
@@ -328,7 +328,7 @@ namespace print {
         /// 打开电子秤钱箱连接
         /// </summary>
         /// <returns></returns>
-        public async Task<object> FreshWayOpen1()
+        public async Task<object> FreshWayOpen1(object input)
         {
             // Returns the string from FreshWay.Instance.open() through openAsync1. Unlike
             // FreshWayOpen, an exception from open() is not caught in this path.
@@ -383,7 +383,7 @@ namespace print {
         /// 关闭电子秤钱箱连接
         /// </summary>
         /// <returns></returns>
-        public async Task<object> FreshWayClose()
+        public async Task<object> FreshWayClose(object input)
         {
             // Closes the FreshWay connection through closeAsync. An exception thrown by close()
             // ends up in the task this async method returns.

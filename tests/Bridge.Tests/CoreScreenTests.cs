@@ -37,7 +37,9 @@ namespace Bridge.Tests
             Assert.Equal(true, bridge.RefreshSecondaryScreen(new object[] { "false", "http://127.0.0.1/next" }).Result);
             Assert.StartsWith("http://127.0.0.1/next|", Texts(form));
 
-            Assert.Equal(true, bridge.CloseSecondaryScreen().Result);
+            // One argument, as the host hands every method (null: the script passed none).
+            object closed = ((System.Threading.Tasks.Task<object>)typeof(print.Print).GetMethod("CloseSecondaryScreen").Invoke(bridge, new object[] { null })).Result;
+            Assert.Equal(true, closed);
             for (int i = 0; i < 50 && !form.IsDisposed; i++) Thread.Sleep(100);
             Assert.True(form.IsDisposed);
         }

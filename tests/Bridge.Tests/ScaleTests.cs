@@ -90,7 +90,7 @@ namespace Bridge.Tests
         public void FreshWay_weighs_tares_zeroes_and_prints()
         {
             Load("1.250");
-            Weight(Call(bridge.FreshWayOpen1()), 1.25, 0, "");
+            Weight(Call(bridge.FreshWayOpen1(null)), 1.25, 0, "");
             Assert.Equal(true, Call(bridge.FreshWayTouchTare("")));
             Weight(Call(bridge.FreshWayOpen("")), 0, 1.25, "T");
             Assert.Equal(true, Call(bridge.FreshWayClearTare("")));
@@ -98,7 +98,7 @@ namespace Bridge.Tests
             Weight(Call(bridge.FreshWayOpen("")), 1.05, 0.2, "T");
             Assert.Equal(true, Call(bridge.FreshWayZeroReset("")));
             Weight(Call(bridge.FreshWayOpen("")), 0, 0, "Z");
-            Assert.Equal(true, Call(bridge.FreshWayClose()));
+            Assert.Equal(true, Call(bridge.FreshWayClose(null)));
             Assert.Equal(true, Call(bridge.FreshWayTest("")));
 
             Assert.Equal(true, Call(bridge.FreshWayOpenCashDrawer("")));
