@@ -158,9 +158,7 @@ namespace Dop.Export.Interfaces.Tasks
     [Flags]
     public enum ExportFeature
     {
-        None = 0,
-        CanPause = 1,
-        ReportsPerItem = 2
+        None = 0
     }
 
     public interface IExportTask

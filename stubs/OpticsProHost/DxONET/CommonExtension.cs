@@ -1,15 +1,8 @@
 // Stand-in for the host's DxONET.Common.Extension namespace: the plug-in imports it but calls
-// none of its members; this one helper only gives the namespace a type.
+// none of its members, so one empty placeholder type lets the using lines compile.
 namespace DxONET.Common.Extension
 {
-    public static class StringExtension
+    internal static class Placeholder
     {
-        /// <summary>
-        /// True when the text is null, empty or white space.
-        /// </summary>
-        public static bool IsNullOrBlank(this string text)
-        {
-            return string.IsNullOrWhiteSpace(text);
-        }
     }
 }

@@ -1,11 +1,8 @@
 // Stand-in for the host's DxONET.Extensibility module system: the module marker ISharedModule,
 // the IService life cycle, the Services entry point with its service locator, and the
-// ExportModuleType attribute (a MEF InheritedExport). The locator answers from instances the
-// host registered, else from the host's MEF container.
+// ExportModuleType attribute (a MEF InheritedExport).
 using System;
-using System.Collections.Generic;
 using System.ComponentModel.Composition;
-using System.ComponentModel.Composition.Hosting;
 
 namespace DxONET.Extensibility
 {
@@ -33,88 +30,30 @@ namespace DxONET.Extensibility
     /// </summary>
     public sealed class Services
     {
-        public static readonly Services Helper = new Services();
-
-        private readonly ServiceLocator locator = new ServiceLocator();
-
-        private Services()
-        {
-        }
-
-        internal ServiceLocator Locator
-        {
-            get { return locator; }
-        }
+        public static Services Helper { get; private set; }
     }
 
     public static class ServiceLocatorHelperExtension
     {
         public static ServiceLocator ServiceLocator(this Services services)
         {
-            if (services == null)
-            {
-                throw new ArgumentNullException("services");
-            }
-
-            return services.Locator;
+            return null;
         }
     }
 
     /// <summary>
-    /// Finds modules and services: first among the instances registered by the host, then in the
-    /// MEF container the host composed its parts in.
+    /// Finds the host's modules and services.
     /// </summary>
     public sealed class ServiceLocator
     {
-        private readonly object sync = new object();
-        private readonly Dictionary<string, object> instances = new Dictionary<string, object>();
-
-        /// <summary>
-        /// The host's MEF container, if any.
-        /// </summary>
-        public CompositionContainer Container { get; set; }
-
-        public void Register<T>(T instance, string contract = null)
-        {
-            lock (sync)
-            {
-                instances[Key(typeof(T), contract)] = instance;
-            }
-        }
-
         public T GetModule<T>(string contract = null)
         {
-            return Resolve<T>(contract);
+            return default(T);
         }
 
         public T GetService<T>()
         {
-            return Resolve<T>(null);
-        }
-
-        private T Resolve<T>(string contract)
-        {
-            lock (sync)
-            {
-                object instance;
-                if (instances.TryGetValue(Key(typeof(T), contract), out instance))
-                {
-                    return (T)instance;
-                }
-            }
-
-            var container = Container;
-            if (container != null)
-            {
-                return contract == null ? container.GetExportedValueOrDefault<T>() : container.GetExportedValueOrDefault<T>(contract);
-            }
-
             return default(T);
-        }
-
-        private static string Key(Type type, string contract)
-        {
-            return type.FullName + "|" + (contract ?? string.Empty);
         }
     }
 }

@@ -2,8 +2,6 @@
 // enum member by the text of its LocalizableEnum attribute.
 using System;
 using System.ComponentModel;
-using System.Globalization;
-using System.Reflection;
 
 namespace DxONET.LocalizationHelpers
 {
@@ -12,10 +10,7 @@ namespace DxONET.LocalizationHelpers
     {
         public LocalizableEnumAttribute(string text)
         {
-            Text = text;
         }
-
-        public string Text { get; private set; }
     }
 
     public class LocalizedEnumConverter : EnumConverter
@@ -23,50 +18,6 @@ namespace DxONET.LocalizationHelpers
         public LocalizedEnumConverter(Type type)
             : base(type)
         {
-        }
-
-        public override object ConvertTo(ITypeDescriptorContext context, CultureInfo culture, object value, Type destinationType)
-        {
-            if (destinationType == typeof(string) && value != null && value.GetType().IsEnum)
-            {
-                var text = GetText(value.GetType(), value.ToString());
-                if (text != null)
-                {
-                    return text;
-                }
-            }
-
-            return base.ConvertTo(context, culture, value, destinationType);
-        }
-
-        public override object ConvertFrom(ITypeDescriptorContext context, CultureInfo culture, object value)
-        {
-            var text = value as string;
-            if (text != null)
-            {
-                foreach (var field in EnumType.GetFields(BindingFlags.Public | BindingFlags.Static))
-                {
-                    var attribute = field.GetCustomAttribute<LocalizableEnumAttribute>();
-                    if (attribute != null && attribute.Text == text)
-                    {
-                        return field.GetValue(null);
-                    }
-                }
-            }
-
-            return base.ConvertFrom(context, culture, value);
-        }
-
-        private static string GetText(Type enumType, string memberName)
-        {
-            var field = enumType.GetField(memberName, BindingFlags.Public | BindingFlags.Static);
-            if (field == null)
-            {
-                return null;
-            }
-
-            var attribute = field.GetCustomAttribute<LocalizableEnumAttribute>();
-            return attribute == null ? null : attribute.Text;
         }
     }
 }

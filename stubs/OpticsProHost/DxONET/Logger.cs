@@ -1,10 +1,6 @@
-// Stand-in for the host's DxONET.Logger: named loggers from LoggerManager, written here to
-// System.Diagnostics.Trace, and the Log.Helper entry point that modules extend with their own
-// logger (e.g. Log.Helper.Print()).
+// Stand-in for the host's DxONET.Logger: named loggers from LoggerManager, and the Log.Helper
+// entry point that modules extend with their own logger (e.g. Log.Helper.Print()).
 using System;
-using System.Collections.Concurrent;
-using System.Diagnostics;
-using System.Globalization;
 
 namespace DxONET.Logger
 {
@@ -25,74 +21,9 @@ namespace DxONET.Logger
 
     public class LoggerManager : SingletonProviderBase<LoggerManager>
     {
-        private readonly ConcurrentDictionary<string, ILogger> loggers = new ConcurrentDictionary<string, ILogger>();
-
         public ILogger GetLogger(string name)
         {
-            return loggers.GetOrAdd(name ?? string.Empty, n => new TraceLogger(n));
-        }
-
-        private sealed class TraceLogger : ILogger
-        {
-            private readonly string name;
-
-            public TraceLogger(string name)
-            {
-                this.name = name;
-            }
-
-            public void Trace(string format, params object[] args)
-            {
-                Write("TRACE", null, format, args);
-            }
-
-            public void Warn(string format, params object[] args)
-            {
-                Write("WARN", null, format, args);
-            }
-
-            public void Warn(Exception exception, string format, params object[] args)
-            {
-                Write("WARN", exception, format, args);
-            }
-
-            public void Error(Exception exception)
-            {
-                Write("ERROR", exception, null, null);
-            }
-
-            public void Error(string format, params object[] args)
-            {
-                Write("ERROR", null, format, args);
-            }
-
-            public void Error(Exception exception, string format, params object[] args)
-            {
-                Write("ERROR", exception, format, args);
-            }
-
-            private void Write(string level, Exception exception, string format, object[] args)
-            {
-                string message = format ?? string.Empty;
-                if (format != null && args != null && args.Length > 0)
-                {
-                    try
-                    {
-                        message = string.Format(CultureInfo.InvariantCulture, format, args);
-                    }
-                    catch (FormatException)
-                    {
-                        message = format + " " + string.Join(", ", args);
-                    }
-                }
-
-                if (exception != null)
-                {
-                    message = message.Length == 0 ? exception.ToString() : message + ": " + exception;
-                }
-
-                System.Diagnostics.Trace.WriteLine(string.Format(CultureInfo.InvariantCulture, "{0:O} {1} [{2}] {3}", DateTime.Now, level, name, message));
-            }
+            return null;
         }
     }
 }
@@ -104,10 +35,6 @@ namespace DxONET.Logger.Extension
     /// </summary>
     public sealed class Log
     {
-        public static readonly Log Helper = new Log();
-
-        private Log()
-        {
-        }
+        public static Log Helper { get; private set; }
     }
 }

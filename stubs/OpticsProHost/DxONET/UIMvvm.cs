@@ -10,7 +10,6 @@ namespace DxONET.UI.Mvvm
     {
         public CloseWindowMessage(bool? dialogResult)
         {
-            DialogResult = dialogResult;
         }
 
         public bool? DialogResult { get; private set; }
@@ -21,14 +20,8 @@ namespace DxONET.UI.Mvvm
     /// </summary>
     public class LandeZaDialogMessage
     {
-        private readonly Action<LandeZaMessageBoxResult> callback;
-
         public LandeZaDialogMessage(string content, Action<LandeZaMessageBoxResult> callback)
         {
-            Content = content;
-            this.callback = callback;
-            Button = MessageBoxButton.OK;
-            Icon = MessageBoxImage.None;
         }
 
         public string Content { get; private set; }
@@ -39,10 +32,6 @@ namespace DxONET.UI.Mvvm
 
         public void ProcessCallback(LandeZaMessageBoxResult result)
         {
-            if (callback != null)
-            {
-                callback(result);
-            }
         }
     }
 
@@ -52,20 +41,8 @@ namespace DxONET.UI.Mvvm
     public class DialogMessage : LandeZaDialogMessage
     {
         public DialogMessage(string content, Action<MessageBoxResult> callback)
-            : base(content, callback == null ? (Action<LandeZaMessageBoxResult>)null : r => callback(ToMessageBoxResult(r)))
+            : base(content, null)
         {
-        }
-
-        private static MessageBoxResult ToMessageBoxResult(LandeZaMessageBoxResult result)
-        {
-            switch (result)
-            {
-                case LandeZaMessageBoxResult.OK: return MessageBoxResult.OK;
-                case LandeZaMessageBoxResult.Cancel: return MessageBoxResult.Cancel;
-                case LandeZaMessageBoxResult.Yes: return MessageBoxResult.Yes;
-                case LandeZaMessageBoxResult.No: return MessageBoxResult.No;
-                default: return MessageBoxResult.None;
-            }
         }
     }
 }

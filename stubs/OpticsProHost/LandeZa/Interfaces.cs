@@ -24,9 +24,6 @@ namespace LandeZa.OpticsPro.Interfaces
     /// </summary>
     public interface IDopItemSource
     {
-        string Name { get; }
-
-        string FilePath { get; }
     }
 
     /// <summary>
@@ -60,15 +57,6 @@ namespace LandeZa.OpticsPro.Interfaces
 
     public class CurrentListChangedEventArgs : EventArgs
     {
-        public CurrentListChangedEventArgs(IDopList previousList, IDopList currentList)
-        {
-            PreviousList = previousList;
-            CurrentList = currentList;
-        }
-
-        public IDopList PreviousList { get; private set; }
-
-        public IDopList CurrentList { get; private set; }
     }
 
     public interface IDopSelectionManager

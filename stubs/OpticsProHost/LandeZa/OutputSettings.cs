@@ -7,91 +7,38 @@ namespace LandeZa.OpticsPro.Interfaces.OutputSettings
 {
     public enum OutputFormatType
     {
-        Jpeg,
-        Tiff8,
-        Tiff16
+        Tiff8
     }
 
     public enum ImageSizeUnit
     {
-        Pixel,
-        Centimeter,
-        Inch
+        Pixel
     }
 
     public enum ImageResolutionUnit
     {
-        PixelsPerInch,
-        PixelsPerCentimeter
+        PixelsPerInch
     }
 
     public enum ImageIccProfile
     {
         sRGB,
-        AdobeRGB,
         Custom
     }
 
     public enum ImageInterpolation
     {
-        Bilinear,
-        Bicubic,
         LCz3
     }
 
     [System.Flags]
     public enum ExifFields
     {
-        None = 0,
-        Orientation = 1,
-        Camera = 2,
-        Shooting = 4,
-        DateTime = 8,
-        Gps = 16,
-        Copyright = 32,
-        All = 0xffffff
     }
 
     public interface IFileOutputSettings
     {
-        string OutputName { get; }
-
-        bool Enabled { get; }
-
-        string DestinationFolder { get; }
-
-        bool DestinationIsOriginalFolder { get; }
-
         string FullOutputPath { get; }
-
-        OutputFormatType FormatType { get; }
-
-        int JpegQuality { get; }
-
-        bool AllowResampling { get; }
-
-        ImageSizeUnit OutputSizeUnit { get; }
-
-        /// <summary>
-        /// Length of the longest edge, in OutputSizeUnit.
-        /// </summary>
-        int OutputWidth { get; }
-
-        ImageResolutionUnit ResolutionUnit { get; }
-
-        int CustomResolution { get; }
-
-        ImageIccProfile IccProfile { get; }
-
-        string CustomIccProfile { get; }
-
-        RenderingIntent RenderingIntent { get; }
-
-        ExifFields SavedExifFields { get; }
-
-        ImageInterpolation InterpolationType { get; }
-
-        int Sharpness { get; }
     }
 }
 

@@ -14,9 +14,6 @@ namespace LandeZa.OpticsPro.Interfaces.Processing
 {
     public enum ProcessingItemStatus
     {
-        Created,
-        Queued,
-        Processing,
         DevelopDone,
         ExportDone,
         Discarded,
@@ -28,8 +25,6 @@ namespace LandeZa.OpticsPro.Interfaces.Processing
 
     public enum ProcessingServicePriority
     {
-        Low,
-        Normal,
         High
     }
 
@@ -39,10 +34,6 @@ namespace LandeZa.OpticsPro.Interfaces.Processing
     public interface IProcessingSource
     {
         string Name { get; }
-
-        string FilePath { get; }
-
-        IDopItem DopItem { get; }
     }
 
     public interface IProcessingItem
@@ -63,9 +54,6 @@ namespace LandeZa.OpticsPro.Interfaces.Processing
     /// </summary>
     public interface INotifiableProcessingItem : IProcessingItem
     {
-        void NotifyStatus(ProcessingItemStatus status);
-
-        void NotifyError(Exception error);
     }
 
     public interface IProcessingService
@@ -82,8 +70,5 @@ namespace LandeZa.OpticsPro.Interfaces.Processing
     /// </summary>
     public interface IProcessingServiceStatistics
     {
-        int ProcessedCount { get; }
-
-        TimeSpan AverageProcessingTime { get; }
     }
 }

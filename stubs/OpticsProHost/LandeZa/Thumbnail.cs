@@ -7,14 +7,6 @@ using LandeZa.OpticsPro.Interfaces.Processing;
 
 namespace LandeZa.OpticsPro.Interfaces.Thumbnail
 {
-    public enum ThumbnailStatus
-    {
-        None,
-        Loading,
-        Ready,
-        Error
-    }
-
     public interface IThumbnail : IDisposable
     {
         event Action<IThumbnail> BitmapChanged;
@@ -27,8 +19,6 @@ namespace LandeZa.OpticsPro.Interfaces.Thumbnail
         /// The rotation of the thumbnail's source (from EXIF).
         /// </summary>
         ImageRotation Rotation { get; }
-
-        ThumbnailStatus Status { get; }
 
         /// <summary>
         /// The bitmap, or null until it is made.
