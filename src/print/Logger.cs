@@ -24,7 +24,7 @@ namespace Print
         {
             try
             {
-                string dir = Path.Combine(Path.GetDirectoryName(typeof(Logger).Assembly.Location), "log");
+                string dir = Path.Combine(print.Print.AssemblyDirectory, "log");
                 string file = Path.Combine(dir, DateTime.Now.ToString("yyyyMMdd") + ".log");
                 lock (locker)
                 {
