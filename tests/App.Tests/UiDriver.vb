@@ -52,19 +52,21 @@ Public Module Ui
         Dim psi As New ProcessStartInfo("mono", """" & exe & """ " & testName)
         psi.UseShellExecute = False
         psi.RedirectStandardOutput = True
+        psi.RedirectStandardError = True
         psi.WorkingDirectory = Path.GetDirectoryName(exe)
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
         For attempt As Integer = 1 To 2
             Using p As Process = Process.Start(psi)
                 Dim output As Task(Of String) = p.StandardOutput.ReadToEndAsync()
+                Dim errors As Task(Of String) = p.StandardError.ReadToEndAsync()
                 If Not p.WaitForExit(120000) Then
                     p.Kill()
-                    Assert.Fail("timed out: " & output.Result)
+                    Assert.Fail("timed out: " & output.Result & errors.Result)
                 End If
                 If p.ExitCode = 0 Then Exit Sub
                 ' A display that refused the connection (another xvfb-run starting) is tried once more.
-                If attempt = 1 AndAlso output.Result.Contains("Could not open display") Then Continue For
-                Assert.Fail(output.Result)
+                If attempt = 1 AndAlso (output.Result & errors.Result).Contains("Could not open display") Then Continue For
+                Assert.Fail("exit code " & p.ExitCode & ": " & output.Result & errors.Result)
             End Using
         Next
     End Sub
