@@ -49,11 +49,21 @@ public class Program
         PrinterJSON printer = JsonConvert.DeserializeObject<PrinterJSON>(args[1])!;
         PapersJSON paper = JsonConvert.DeserializeObject<PapersJSON>(args[2])!;
 
-        // Reports Printing before the download starts, and PrintFile later reports Success or
-        // Failed on the same object.
+        // Reports Printing before the download starts, and PrintFile (or the catch below) later reports
+        // Success or Failed on the same object.
         ReturnJson(printData, "Printing");
 
-        await PrintFile(printData, printer, paper);
+        try
+        {
+            await PrintFile(printData, printer, paper);
+        }
+        catch (Exception)
+        {
+            // A link that cannot be downloaded, or a printer that is not installed or refuses the
+            // job, reports Failed and leaves no downloaded photo behind.
+            File.Delete("image.jpeg");
+            ReturnJson(printData, "Failed");
+        }
         Environment.Exit(0);
     }
 

@@ -89,6 +89,34 @@ public class PhotoPrintTests
         Assert.True(SpinWait.SpinUntil(() => CompletedJobs() > jobsBefore, 20000));
     }
 
+    [Theory]
+    [InlineData("missing.jpg", "PDF")]
+    [InlineData("photo.jpg", "NoSuchPrinter")]
+    public void PrintJob_ReportsFailedWhenTheDownloadOrThePrinterFails(string file, string printerName)
+    {
+        string dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName;
+        var stream = new MemoryStream();
+        new System.Drawing.Bitmap(60, 40).Save(stream, System.Drawing.Imaging.ImageFormat.Jpeg);
+        var listener = new HttpListener();
+        listener.Prefixes.Add("http://127.0.0.1:18766/");
+        listener.Start();
+        new Thread(() =>
+        {
+            var context = listener.GetContext();
+            if (context.Request.Url.AbsolutePath == "/photo.jpg") context.Response.OutputStream.Write(stream.ToArray(), 0, (int)stream.Length);
+            else context.Response.StatusCode = 404;
+            context.Response.Close();
+        }).Start();
+        string paper = "{\"paper_name\":\"A4\",\"paper_width\":826,\"paper_height\":1169}";
+
+        var (code, lines) = Run(dir, "{\"id\":\"43\",\"link\":\"http://127.0.0.1:18766/" + file + "\",\"qty\":1}", "{\"printer_name\":\"" + printerName + "\"}", paper);
+        listener.Stop();
+
+        Assert.Equal(0, code);
+        Assert.Equal(new[] { "Printing", "Failed" }, lines.Select(l => (string)JObject.Parse(l)["status"]));
+        Assert.False(File.Exists(Path.Combine(dir, "image.jpeg")));
+    }
+
     static int CompletedJobs()
     {
         var info = new ProcessStartInfo("lpstat", "-W completed -o PDF") { UseShellExecute = false, RedirectStandardOutput = true };
