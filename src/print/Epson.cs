@@ -389,8 +389,10 @@ namespace Print
                 }
 
                 //中间插入图表。
-                Image img = Image.FromFile(inputcode);
-                e.Graphics.DrawImage(img, 60, fromTop, 100, 100);
+                using (Image img = Image.FromFile(inputcode))
+                {
+                    e.Graphics.DrawImage(img, 60, fromTop, 100, 100);
+                }
                 fromTop += 105;
 
 
@@ -551,8 +553,10 @@ namespace Print
                 }
 
                 //中间插入图表。
-                Image img = Image.FromFile(inputcode);
-                e.Graphics.DrawImage(img, 60, fromTop, 100, 100);
+                using (Image img = Image.FromFile(inputcode))
+                {
+                    e.Graphics.DrawImage(img, 60, fromTop, 100, 100);
+                }
                 fromTop += 105;
 
 
