@@ -82,7 +82,6 @@ namespace Print
                         if (CacheHelper.Get(code) == null)
                         {
                             Logger.WriteLine(code + "没有打印过，开始进入打印");
-                            CacheHelper.Set(code, code, 1440);
                         }
 
                         else
@@ -93,16 +92,25 @@ namespace Print
                     }
 
                     string strLine = (string)inputObject;
-                    ESCPrinter.Instance.Print(strLine,PRINTER_NAME);
+                    if (!ESCPrinter.Instance.Print(strLine,PRINTER_NAME))
+                    {
+                        return false;
+                    }
+                    //打印成功后才记下，失败的可以重打
+                    if (isUnique)
+                    {
+                        CacheHelper.Set(code, code, 1440);
+                    }
                 }
-                catch { }
+                catch { return false; }
             }
-            catch (Exception) { }
+            catch (Exception) { return false; }
             Logger.WriteLine("PrintLine6:" + System.DateTime.Now.ToLongTimeString());
             return true;
         }
         public bool PrintLineOld(object input)
         {
+            bool printEnd = false;
             try
             {
                 object[] parms = (object[])input;
@@ -139,7 +147,6 @@ namespace Print
                         if (CacheHelper.Get(code) == null)
                         {
                             Logger.WriteLine(code + "没有打印过，开始进入打印");
-                            CacheHelper.Set(code, code, 1440);
                         }
 
                         else
@@ -158,12 +165,13 @@ namespace Print
                         {
                             pdPrint.DocumentName = "Testing";
                             pdPrint.Print();
-                            bool printEnd = false;
 
                             do
                             {
                                 if (m_objAPI.Status.ToString().Contains(com.epson.pos.driver.ASB.fptr_asb_receipt_printend.ToString()))
                                     printEnd = true;
+                                else if (m_objAPI.Status.ToString().Contains(com.epson.pos.driver.ASB.fptr_asb_off_line.ToString()))
+                                    break;
                             } while (printEnd == false);
                         }
                         else
@@ -180,12 +188,17 @@ namespace Print
                     {
 
                     }
+                    //打印完成后才记下，失败的可以重打
+                    if (printEnd && isUnique)
+                    {
+                        CacheHelper.Set(code, code, 1440);
+                    }
                 }
-                catch { }
+                catch { return false; }
             }
-            catch (Exception) { }
+            catch (Exception) { return false; }
             Logger.WriteLine("PrintLine6:" + System.DateTime.Now.ToLongTimeString());
-            return true;
+            return printEnd;
         }
 
         private void pdPrint_PrintPage(object sender, PrintPageEventArgs e)
@@ -269,6 +282,7 @@ namespace Print
         }
         public bool PrintLineAndCode(string str, string tail, string code, string path, string key, bool isUnique)
         {
+            bool printEnd = false;
             try
             {
 
@@ -300,7 +314,6 @@ namespace Print
                         if (CacheHelper.Get(key) == null)
                         {
                             Logger.WriteLine(key + "没有打印过，开始进入打印");
-                            CacheHelper.Set(key, key, 1440);
                         }
 
                         else
@@ -319,13 +332,14 @@ namespace Print
                         {
                             pdPrint.DocumentName = "Testing";
                             pdPrint.Print();
-                            bool printEnd = false;
 
                             do
                             {
                                 if (m_objAPI.Status.ToString().Contains(com.epson.pos.driver.ASB.fptr_asb_receipt_printend.ToString()))
 
                                     printEnd = true;
+                                else if (m_objAPI.Status.ToString().Contains(com.epson.pos.driver.ASB.fptr_asb_off_line.ToString()))
+                                    break;
                             } while (printEnd == false);
                         }
                         else
@@ -342,12 +356,17 @@ namespace Print
                     {
 
                     }
+                    //打印完成后才记下，失败的可以重打
+                    if (printEnd && isUnique)
+                    {
+                        CacheHelper.Set(key, key, 1440);
+                    }
                 }
-                catch { }
+                catch { return false; }
             }
-            catch (Exception) { }
+            catch (Exception) { return false; }
             Logger.WriteLine("PrintLine6:" + System.DateTime.Now.ToLongTimeString());
-            return true;
+            return printEnd;
         }
         private void pdPrint_PrintPage1(object sender, PrintPageEventArgs e)
         {
@@ -444,6 +463,7 @@ namespace Print
 
         public bool PrintLineAndCodeAPP(string str, string tail, string code, string path)
         {
+            bool printEnd = false;
             try
             {
                 //生成二维码
@@ -483,13 +503,14 @@ namespace Print
                         {
                             pdPrint.DocumentName = "Testing";
                             pdPrint.Print();
-                            bool printEnd = false;
 
                             do
                             {
                                 if (m_objAPI.Status.ToString().Contains(com.epson.pos.driver.ASB.fptr_asb_receipt_printend.ToString()))
 
                                     printEnd = true;
+                                else if (m_objAPI.Status.ToString().Contains(com.epson.pos.driver.ASB.fptr_asb_off_line.ToString()))
+                                    break;
                             } while (printEnd == false);
                         }
                         else
@@ -507,12 +528,12 @@ namespace Print
 
                     }
                 }
-                catch { }
+                catch { return false; }
                 #endregion
             }
-            catch (Exception) { }
+            catch (Exception) { return false; }
          
-            return true;
+            return printEnd;
         }
         private void pdPrint_PrintPageAPP(object sender, PrintPageEventArgs e)
         {

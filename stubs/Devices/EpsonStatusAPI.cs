@@ -2,7 +2,8 @@
  * Stands in for the Epson printer status SDK (com.epson.pos.driver.StatusAPI with OpenType,
  * ErrorCode and ASB) that Epson.cs uses to watch a receipt printer while a job prints. This
  * stand-in watches the CUPS queue of the same name: OpenMonPrinter succeeds when the queue exists,
- * and Status reports ASB.fptr_asb_receipt_printend once the queue holds no unfinished job.
+ * and Status reports ASB.fptr_asb_receipt_printend once the queue holds no unfinished job, and
+ * ASB.fptr_asb_off_line while a job waits on a stopped queue (a printer that cannot go on).
  */
 using System;
 using System.Diagnostics;
@@ -27,7 +28,8 @@ namespace com.epson.pos.driver
     {
         fptr_asb_none = 0,
         fptr_asb_printing = 1,
-        fptr_asb_receipt_printend = 2
+        fptr_asb_receipt_printend = 2,
+        fptr_asb_off_line = 4
     }
 
     public class StatusAPI
@@ -66,7 +68,12 @@ namespace com.epson.pos.driver
                 // lpstat -o lists the jobs not yet finished on the queue; polled at most every 100 ms.
                 Thread.Sleep(100);
                 string jobs = Lpstat("-o", printerName);
-                return string.IsNullOrEmpty(jobs) ? ASB.fptr_asb_receipt_printend : ASB.fptr_asb_printing;
+                if (string.IsNullOrEmpty(jobs))
+                {
+                    return ASB.fptr_asb_receipt_printend;
+                }
+                string printer = Lpstat("-p", printerName);
+                return printer != null && printer.Contains(" disabled") ? ASB.fptr_asb_printing | ASB.fptr_asb_off_line : ASB.fptr_asb_printing;
             }
         }
 

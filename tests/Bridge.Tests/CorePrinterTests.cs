@@ -6,6 +6,7 @@ using System.IO;
 using System.Linq;
 using System.Text;
 using System.Threading;
+using System.Threading.Tasks;
 using Newtonsoft.Json.Linq;
 using Xunit;
 
@@ -97,6 +98,60 @@ namespace Bridge.Tests
             Assert.Equal(200, Code(bridge.EpsonPrintLine(new object[] { "24^收银!" + code, code, false }).Result));
             data = printer.WaitFor(d => Count(d, line) == 2);
             Assert.Equal(2, Count(data, line));
+        }
+
+        [Fact]
+        public void EpsonPrintLine_RepliesFailureWhenTheArgumentsOrALineCannotBeRead()
+        {
+            print.Print bridge = new print.Print();
+
+            Assert.Equal(888, Code(bridge.EpsonPrintLine(new object[] { "24^收银" }).Result));
+            Assert.Equal(888, Code(bridge.EpsonPrintLine(new object[] { "x^收银", "ORDER-" + Guid.NewGuid().ToString("N"), false }).Result));
+        }
+
+        [Fact]
+        public void EpsonPrintLine_PrintsAUniqueCodeWhoseFirstPrintFailed()
+        {
+            string code = "ORDER-" + Guid.NewGuid().ToString("N");
+            byte[] line = GB.GetBytes("收银 " + code);
+            print.Print bridge = new print.Print();
+
+            Assert.Equal(888, Code(bridge.EpsonPrintLine(new object[] { "x^收银 " + code, code, true }).Result));
+            Assert.Equal(200, Code(bridge.EpsonPrintLine(new object[] { "24^收银 " + code, code, true }).Result));
+            Assert.Equal(1, Count(printer.WaitFor(d => Count(d, line) >= 1), line));
+        }
+
+        [Fact]
+        public void EpsonPrintLineAndEpsonPrintLineAndCode_ReplyFailureWhenThePrinterIsMissing()
+        {
+            string output = Core.RunHost(new[] { "EPSON_PRINTER", "NO_SUCH_EPSON" }, "EpsonPrintLine", "[\"24^收银\",\"ORDER-1\",false]",
+                "EpsonPrintLineAndCode", "[\"14^欢迎\",\"10^谢谢\",\"C\",\"/tmp/code.png\",\"K-1\",false]");
+
+            string[] replies = output.Trim().Split('\n');
+            Assert.Equal(888, Code(replies[0]));
+            Assert.Equal(888, Code(replies[1]));
+        }
+
+        [Fact]
+        public void EpsonPrintLineAndCode_StopsWaitingWhenThePrinterIsStopped()
+        {
+            // A queue of its own, stopped as CUPS stops a printer that cannot go on (out of paper, off line).
+            string queue = "EPSON_STOPPED_" + Process.GetCurrentProcess().Id;
+            Core.Run("lpadmin", "-p " + queue + " -E -v socket://127.0.0.1:9");
+            Core.Run("cupsdisable", queue);
+            try
+            {
+                Task<string> run = Task.Run(() => Core.RunHost(new[] { "EPSON_PRINTER", queue }, "EpsonPrintLineAndCode", "[\"14^欢迎\",\"10^谢谢\",\"C\",\"/tmp/code.png\",\"K-1\",false]"));
+
+                Assert.True(run.Wait(TimeSpan.FromSeconds(60)), "the bridge did not reply");
+                Assert.Equal(888, Code(run.Result.Trim()));
+            }
+            finally
+            {
+                // with the queue gone a host still waiting sees no unfinished job and ends
+                Core.Run("cancel", "-a " + queue);
+                Core.Run("lpadmin", "-x " + queue);
+            }
         }
 
         [Fact]
