@@ -73,15 +73,20 @@ namespace print
 
             aPort.Open();
 
-            byte[] command = { 0x1B, 0x74, 0x20 };
-            aPort.Write(command, 0, command.Length);
+            try
+            {
+                byte[] command = { 0x1B, 0x74, 0x20 };
+                aPort.Write(command, 0, command.Length);
 
-            aPort.Encoding = Encoding.GetEncoding("GB2312");
-            aPort.WriteLine("");
-            aPort.WriteLine(str);
-            aPort.WriteLine("");
-
-            aPort.Close();
+                aPort.Encoding = Encoding.GetEncoding("GB2312");
+                aPort.WriteLine("");
+                aPort.WriteLine(str);
+                aPort.WriteLine("");
+            }
+            finally
+            {
+                aPort.Close();
+            }
             return true;
         }
     }
