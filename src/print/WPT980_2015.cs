@@ -67,8 +67,10 @@ namespace print
         {
             try
             {
-                Bitmap scrImage = new Bitmap(IMAGE_NAME);
-                e.Graphics.DrawImage(scrImage, new Point(0, 0));
+                using (Bitmap scrImage = new Bitmap(IMAGE_NAME))
+                {
+                    e.Graphics.DrawImage(scrImage, new Point(0, 0));
+                }
             }
             catch (Exception)
             {
