@@ -463,8 +463,8 @@ namespace BrariRix
         {
             try
             {
-                // Uses mode 4 on sector 0. The string WriteCode and the parameterless ReadCode
-                // call this after GetCardNumb.
+                // Uses mode 4 on sector 0. The parameterless ReadCode calls this after
+                // GetCardNumb.
                 state = rf_authentication(icdev, 4, 0);
                 if (state == 0)
                 {
@@ -576,9 +576,10 @@ namespace BrariRix
         public bool WriteCode(string writestring)
         {
             bool raise = false;
-            // Select, then authenticate sector 0, then write block 4. The card is halted whether
-            // or not the write succeeds, but not when selection or authentication fails.
-            if (!string.IsNullOrEmpty(GetCardNumb()) && Authentication())
+            // Select, then authenticate sector 1, then write block 4, the first block of that
+            // sector. The card is halted whether or not the write succeeds, but not when selection
+            // or authentication fails.
+            if (!string.IsNullOrEmpty(GetCardNumb()) && Authentication(1))
             {
                 state = rf_write(icdev, 4, writestring);
                 if (state == 0)
@@ -784,11 +785,15 @@ namespace BrariRix
         /// <returns>true成功</returns>
         public bool ChangePassword(string oldpassword, string newpassword)
         {
-            byte[] oldData = { 255, 255, 255, 255, 255, 255 };
-            byte[] newData = { 255, 255, 255, 255, 255, 255 };
-            // The key arrays are passed by reference to their first elements, with sector 1 and
-            // fixed byte arguments.
-            state = rf_changeb3(icdev, 1, ref oldData[0], 255, 7, 128, 105, 0, ref newData[0]);
+            // Each password is 12 hex digits, the six bytes of a key.
+            byte[] oldData = Enumerable.Range(0, 6).Select(i => Convert.ToByte(oldpassword.Substring(i * 2, 2), 16)).ToArray();
+            byte[] newData = Enumerable.Range(0, 6).Select(i => Convert.ToByte(newpassword.Substring(i * 2, 2), 16)).ToArray();
+            // The old key opens sector 1; the new key is then written there as key A and key B,
+            // passed by reference to the array's first element, with fixed access bytes.
+            if (LoadKey(1, oldData) && !string.IsNullOrEmpty(GetCardNum(1)) && Authentication(1))
+            {
+                state = rf_changeb3(icdev, 1, ref newData[0], 255, 7, 128, 105, 0, ref newData[0]);
+            }
             if (state == 0)
             {
                 return true;
@@ -814,11 +819,11 @@ namespace BrariRix
         /// <summary>
         /// 读钱包
         /// </summary>
-        public bool EquipmentReadval(byte Address)
+        public bool EquipmentReadval(byte Address, out ulong blockInfo)
         {
-            ulong blockInfo = 0;
-            // Only the success of rf_readval is reported; the value read into blockInfo is not
-            // returned.
+            blockInfo = 0;
+            // The value read is handed back in blockInfo; the result reports whether rf_readval
+            // succeeded.
             state = rf_readval(icdev, Address, ref blockInfo);
             if (state == 0)
             {
