@@ -116,15 +116,15 @@ public bool Pay(string storeCode, string operatorCode, ref ABCPosInfo oInfo)
             stringBuilder.Append(oInfo.MemoInfo);
             Logger.WriteLine("OutputDetail:交易金额：" + tradeMoneyStr);
             Logger.WriteLine("OutputDetail:交易类型：" + oInfo.PosType);
-            StringBuilder sOrderNum = new StringBuilder();
-            StringBuilder sBankOrder = new StringBuilder();
+            StringBuilder sOrderNum = new StringBuilder(256);
+            StringBuilder sBankOrder = new StringBuilder(256);
            //卡号
-            StringBuilder sCardNum = new StringBuilder();
-            StringBuilder sMerchantID = new StringBuilder();
-            StringBuilder sPayTime = new StringBuilder();
-            StringBuilder sPayWay = new StringBuilder();
-            StringBuilder sCouponAmout = new StringBuilder();
-            StringBuilder sLastErrMsg = new StringBuilder();
+            StringBuilder sCardNum = new StringBuilder(256);
+            StringBuilder sMerchantID = new StringBuilder(256);
+            StringBuilder sPayTime = new StringBuilder(256);
+            StringBuilder sPayWay = new StringBuilder(256);
+            StringBuilder sCouponAmout = new StringBuilder(256);
+            StringBuilder sLastErrMsg = new StringBuilder(256);
 
             try
             {

@@ -4,7 +4,7 @@
  * with the order number (date and the terminal's next trace number), bank order, masked card,
  * merchant id, pay time and pay way, or 1 with the reason in sLastErrMsg. FT_Refund takes the
  * original order number and the amount and answers 0, or 1 with the reason. The caller's output
- * buffers are StringBuilders of the default 16 characters, so no answer is longer than 15 bytes.
+ * buffers are StringBuilders of 256 characters; each answer here is cut to 15 bytes.
  */
 #include <stdio.h>
 #include <string.h>
