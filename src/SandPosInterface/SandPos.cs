@@ -38,7 +38,7 @@ namespace SandPosInterface
         /// <summary>
         /// 同一时间只能执行一次支付
         /// </summary>
-        private static bool ispaying = false;
+        private static int ispaying = 0;
         /// <summary>
         /// 呼叫卡机付款接口
         /// </summary>
@@ -46,7 +46,7 @@ namespace SandPosInterface
         /// <returns>true - 成功； false - 失败</returns>
         public static bool Pay(ref SandPosInfo oInfo)
         {
-            while (ispaying)
+            while (ispaying != 0)
             {
                 System.Threading.Thread.Sleep(1000);
             }
@@ -103,7 +103,10 @@ namespace SandPosInterface
 
             StringBuilder sbRecvData = new StringBuilder(324 + 323);
 
-            ispaying = true;
+            while (System.Threading.Interlocked.CompareExchange(ref ispaying, 1, 0) != 0)
+            {
+                System.Threading.Thread.Sleep(1000);
+            }
             try
             {
                 int nResult;
@@ -143,7 +146,7 @@ namespace SandPosInterface
             {
                 oInfo.Message = ex.Message;
             }
-            ispaying = false;
+            ispaying = 0;
             return blnResult;
         }
 
