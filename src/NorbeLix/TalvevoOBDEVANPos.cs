@@ -65,7 +65,7 @@ namespace NorbeLix
                 //00-刷银联卡交易 01-银联卡撤销交易 02-银联卡退款交易
             }
             //12位以内唯一订单号
-            string sECRRef = "REF001";
+            string sECRRef = DateTime.Now.ToString("yyMMddHHmmss");
 
             try
             {
