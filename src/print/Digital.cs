@@ -201,57 +201,51 @@ namespace print
         public Boolean PrintLine(object input)
         {
             OpenPrinter();
-            try
+            // The input must be a string; any other type throws InvalidCastException at this cast.
+            string content = (string)input;
+
+            string[] strCollections = content.Split('@');
+
+            for (int i = 0; i < strCollections.Length; i++)
             {
-                // The input must be a string; any other type throws InvalidCastException at this cast.
-                string content = (string)input;
-
-                string[] strCollections = content.Split('@');
-
-                for (int i = 0; i < strCollections.Length; i++)
+                string[] strPubValue = strCollections[i].ToString().Split('^');
+                if (strPubValue.Length > 1)
                 {
-                    string[] strPubValue = strCollections[i].ToString().Split('^');
-                    if (strPubValue.Length > 1)
+                    string outStrInfo = Common.getCorrectStr(strPubValue[1].ToString()) + "\r\n";
+                    string valStr = strPubValue[0].ToString();
+                    valStr = valStr.Replace('!', ' ');
+                    int val = Convert.ToInt32(valStr);
+
+                    if (val < 10)
                     {
-                        string outStrInfo = Common.getCorrectStr(strPubValue[1].ToString()) + "\r\n";
-                        string valStr = strPubValue[0].ToString();
-                        valStr = valStr.Replace('!', ' ');
-                        int val = Convert.ToInt32(valStr);
-
-                        if (val < 10)
-                        {
-                            val = 10;
-                        }
-
-                        val -= 1;
-
-                        PrintText(outStrInfo, val);
+                        val = 10;
                     }
-                    else
-                    {
-                        string outStrInfo = Common.getCorrectStr(strCollections[i].ToString()) + "\r\n";
-                        PrintText(outStrInfo, 10);
-                    }
+
+                    val -= 1;
+
+                    PrintText(outStrInfo, val);
                 }
-
-                // Eight blank padding lines follow the content, then a 300 ms pause before the paper
-                // is cut and the printer is closed.
-                PrintText("       \r\n", 10);
-                PrintText("       \r\n", 10);
-                PrintText("       \r\n", 10);
-                PrintText("       \r\n", 10);
-                PrintText("       \r\n", 10);
-                PrintText("       \r\n", 10);
-                PrintText("       \r\n", 10);
-                PrintText("       \r\n", 10);
-
-                Thread.Sleep(300);
-                CutPaper();
+                else
+                {
+                    string outStrInfo = Common.getCorrectStr(strCollections[i].ToString()) + "\r\n";
+                    PrintText(outStrInfo, 10);
+                }
             }
-            finally
-            {
-                ClosePrinterEx();
-            }
+
+            // Eight blank padding lines follow the content, then a 300 ms pause before the paper
+            // is cut and the printer is closed.
+            PrintText("       \r\n", 10);
+            PrintText("       \r\n", 10);
+            PrintText("       \r\n", 10);
+            PrintText("       \r\n", 10);
+            PrintText("       \r\n", 10);
+            PrintText("       \r\n", 10);
+            PrintText("       \r\n", 10);
+            PrintText("       \r\n", 10);
+
+            Thread.Sleep(300);
+            CutPaper();
+            ClosePrinterEx();
 
             return true;
         }
@@ -267,13 +261,44 @@ namespace print
             savebmp(code, path);
             Thread.Sleep(300);
             OpenPrinter();
-            try
+            string[] strCollections = str.Split('@');
+            StringBuilder strBuber = new StringBuilder();
+            for (int i = 0; i < strCollections.Length; i++)
             {
-                string[] strCollections = str.Split('@');
-                StringBuilder strBuber = new StringBuilder();
-                for (int i = 0; i < strCollections.Length; i++)
+                string[] strPubValue = strCollections[i].ToString().Split('^');
+                if (strPubValue.Length > 1)
                 {
-                    string[] strPubValue = strCollections[i].ToString().Split('^');
+                    string outStrInfo = Common.getCorrectStr(strPubValue[1].ToString()) + "\r\n";
+                    string valStr = strPubValue[0].ToString();
+                    valStr = valStr.Replace('!', ' ');
+                    int val = Convert.ToInt32(valStr);
+
+                    if (val < 10)
+                    {
+                        val = 10;
+                    }
+
+                    val -= 1;
+
+                    PrintText(outStrInfo, val);
+                }
+                else
+                {
+                    string outStrInfo = Common.getCorrectStr(strCollections[i].ToString()) + "\r\n";
+                    PrintText(outStrInfo, 10);
+                }
+            }
+
+            PrintBitmap_stdcall(path);
+
+            PrintText("       \r\n", 10);
+            //页脚
+            if (tail.Trim() != string.Empty)
+            {
+                string[] strCollectionsTail = tail.Split('@');
+                for (int i = 0; i < strCollectionsTail.Length; i++)
+                {
+                    string[] strPubValue = strCollectionsTail[i].ToString().Split('^');
                     if (strPubValue.Length > 1)
                     {
                         string outStrInfo = Common.getCorrectStr(strPubValue[1].ToString()) + "\r\n";
@@ -288,74 +313,37 @@ namespace print
 
                         val -= 1;
 
-                        PrintText(outStrInfo, val);
+                        // outStrInfo ends with \r\n, which Trim removes, so an entry with empty
+                        // text prints nothing.
+                        if (outStrInfo.Trim() != string.Empty)
+                        {
+                            PrintText(outStrInfo, val);
+                        }
                     }
                     else
                     {
-                        string outStrInfo = Common.getCorrectStr(strCollections[i].ToString()) + "\r\n";
-                        PrintText(outStrInfo, 10);
-                    }
-                }
-
-                PrintBitmap_stdcall(path);
-
-                PrintText("       \r\n", 10);
-                //页脚
-                if (tail.Trim() != string.Empty)
-                {
-                    string[] strCollectionsTail = tail.Split('@');
-                    for (int i = 0; i < strCollectionsTail.Length; i++)
-                    {
-                        string[] strPubValue = strCollectionsTail[i].ToString().Split('^');
-                        if (strPubValue.Length > 1)
+                        string outStrInfo = Common.getCorrectStr(strCollectionsTail[i].ToString()) + "\r\n";
+                        if (outStrInfo.Trim() != string.Empty)
                         {
-                            string outStrInfo = Common.getCorrectStr(strPubValue[1].ToString()) + "\r\n";
-                            string valStr = strPubValue[0].ToString();
-                            valStr = valStr.Replace('!', ' ');
-                            int val = Convert.ToInt32(valStr);
-
-                            if (val < 10)
-                            {
-                                val = 10;
-                            }
-
-                            val -= 1;
-
-                            // outStrInfo ends with \r\n, which Trim removes, so an entry with empty
-                            // text prints nothing.
-                            if (outStrInfo.Trim() != string.Empty)
-                            {
-                                PrintText(outStrInfo, val);
-                            }
-                        }
-                        else
-                        {
-                            string outStrInfo = Common.getCorrectStr(strCollectionsTail[i].ToString()) + "\r\n";
-                            if (outStrInfo.Trim() != string.Empty)
-                            {
-                                PrintText(outStrInfo, 10);
-                            }
+                            PrintText(outStrInfo, 10);
                         }
                     }
                 }
-
-                //多留几行，不然不够
-                PrintText("       \r\n", 10);
-                PrintText("       \r\n", 10);
-                PrintText("       \r\n", 10);
-                PrintText("       \r\n", 10);
-                PrintText("       \r\n", 10);
-                PrintText("       \r\n", 10);
-                PrintText("       \r\n", 10);
-                PrintText("       \r\n", 10);
-
-                Thread.Sleep(300);
-                CutPaper();
             }
-            finally
-            {
-                ClosePrinterEx();
-            }
+
+            //多留几行，不然不够
+            PrintText("       \r\n", 10);
+            PrintText("       \r\n", 10);
+            PrintText("       \r\n", 10);
+            PrintText("       \r\n", 10);
+            PrintText("       \r\n", 10);
+            PrintText("       \r\n", 10);
+            PrintText("       \r\n", 10);
+            PrintText("       \r\n", 10);
+
+            Thread.Sleep(300);
+            CutPaper();
+            ClosePrinterEx();
 
             return true;
         }
