@@ -224,7 +224,7 @@ namespace LandeZa.OpticsPro.Export.Print.Service
                 || status == ProcessingItemStatus.Discarded)
             {
                 // The listener is notified before unsubscribing so it still sees the final status.
-                this.processingItem.ProcessingItemStatusChanged -= this.OnProcessingItemStatusChanged;
+                sender.ProcessingItemStatusChanged -= this.OnProcessingItemStatusChanged;
             }
         }
 
