@@ -185,9 +185,9 @@ namespace LandeZa.OpticsPro.Export.Print.Service
 
         public void Dispose()
         {
-            // This deletes the parent of the session folder, i.e. the root print folder passed to
-            // the constructor, not only this session's folder.
-            DirectoryHelper.Instance.TryDeleteDirectory(Path.GetDirectoryName(this.sessionPrintFilesFolder), true);
+            // Only this session's folder is deleted; the shared root print folder stays for the
+            // other sessions.
+            DirectoryHelper.Instance.TryDeleteDirectory(this.sessionPrintFilesFolder, true);
         }
 
         #endregion
