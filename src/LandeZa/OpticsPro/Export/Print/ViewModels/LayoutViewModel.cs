@@ -338,6 +338,8 @@ namespace LandeZa.OpticsPro.Export.Print.ViewModels
       this.RaisePropertyChanged(() => this.MaxCellSizeWidth);
       this.RaisePropertyChanged(() => this.MinCellSizeHeight);
       this.RaisePropertyChanged(() => this.MinCellSizeWidth);
+      this.RaisePropertyChanged(() => this.HorizontalSpacing);
+      this.RaisePropertyChanged(() => this.VerticalSpacing);
     }
 
     private void MarginChanged()
@@ -354,6 +356,8 @@ namespace LandeZa.OpticsPro.Export.Print.ViewModels
       this.RaisePropertyChanged(() => this.MaxMarginTop);
       this.RaisePropertyChanged(() => this.MaxMarginRight);
       this.RaisePropertyChanged(() => this.MaxMarginBottom);
+      this.RaisePropertyChanged(() => this.HorizontalSpacing);
+      this.RaisePropertyChanged(() => this.VerticalSpacing);
     }
 
     private void LayoutChanged()
@@ -364,12 +368,13 @@ namespace LandeZa.OpticsPro.Export.Print.ViewModels
       this.RaisePropertyChanged(() => this.MaxRows);
       this.RaisePropertyChanged(() => this.RotateToFit);
       this.RaisePropertyChanged(() => this.CropToFill);
+      this.RaisePropertyChanged(() => this.HorizontalSpacing);
+      this.RaisePropertyChanged(() => this.VerticalSpacing);
     }
 
     private void RefreshMetricProperties()
     {
-      // Raises every property whose shown value depends on the unit. Spacing is not raised, so its
-      // binding keeps the old unit until it is read again.
+      // Raises every property whose shown value depends on the unit.
       this.RaisePropertyChanged(() => this.MeasurementUnit);
       this.RaisePropertyChanged(() => this.MarginLeft);
       this.RaisePropertyChanged(() => this.MarginTop);
@@ -389,6 +394,8 @@ namespace LandeZa.OpticsPro.Export.Print.ViewModels
       this.RaisePropertyChanged(() => this.MaxCellSizeWidth);
       this.RaisePropertyChanged(() => this.MinCellSizeHeight);
       this.RaisePropertyChanged(() => this.MaxCellSizeHeight);
+      this.RaisePropertyChanged(() => this.HorizontalSpacing);
+      this.RaisePropertyChanged(() => this.VerticalSpacing);
     }
     #endregion Methods
   }
