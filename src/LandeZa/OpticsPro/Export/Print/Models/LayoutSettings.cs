@@ -500,8 +500,8 @@ namespace LandeZa.OpticsPro.Export.Print.Models
             // from the constructor is kept.
             if (defaultSettings.CellSize.Height > 0 && defaultSettings.CellSize.Width > 0)
             {
-                // Assigned directly to avoid the setter clamps. CalculateMaxCell* below then
-                // brings the values back within range.
+                // Assigned directly to avoid the setter clamps. The calls below then bring the
+                // values back within range.
                 cellSize.X = defaultSettings.CellSize.Width;
                 cellSize.Y = defaultSettings.CellSize.Height;
             }
@@ -511,6 +511,13 @@ namespace LandeZa.OpticsPro.Export.Print.Models
 
             CalculateMaxCellWidth();
             CalculateMaxCellHeight();           
+
+            // CalculateMaxCell* clamp only when the maximum moves, which the margin setters may
+            // already have done, so the loaded size is clamped and its spacing derived here too.
+            ValidateCellWidth();
+            ValidateCellHeight();
+            CalculateHorizontalSpacing();
+            CalculateVerticalSpacing();
         }
 
         public void SaveSettings()
@@ -632,7 +639,7 @@ namespace LandeZa.OpticsPro.Export.Print.Models
             CalculateMaxColumnCount();
          
             // A non-short-circuit | so that both validations always run.
-            if (ValidateRows() | ValidateColumns())
+            if (!ValidateRows() | !ValidateColumns())
             {
                 RaiseEvent(LayoutChanged);
             }
