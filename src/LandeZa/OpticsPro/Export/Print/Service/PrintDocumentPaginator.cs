@@ -79,7 +79,7 @@ namespace LandeZa.OpticsPro.Export.Print.Service
             // construction ends.
             this.documentGenerator.PrepareDocument();
             // JobCounter is static and shared by all paginators; it grows by one per job and is
-            // reset to 1 only when the current list changes.
+            // reset to 0 only when the current list changes.
             JobCounter++;
         }
 
@@ -236,9 +236,9 @@ namespace LandeZa.OpticsPro.Export.Print.Service
         /// <param name="args"></param>
         private void SelectionManagerOnCurrentListChanged(object sender, CurrentListChangedEventArgs args)
         {
-            // Sets rather than zeroes the counter, so the next job created after a list change
-            // reads 2 because the constructor increments it.
-            JobCounter = 1;
+            // Zeroed, so the next job created after a list change reads 1 once the constructor
+            // increments it.
+            JobCounter = 0;
         }
 
         #endregion private methods

@@ -149,7 +149,7 @@ namespace LandeZa.OpticsPro.Export.Print.Service
         public void IncrementPageWithRatio(uint count, double progress)
         {
             IncrementPageInternal(count);
-            Increment((uint)progress);
+            Increment(progress);
         }
 
         public void SetProcessingStep(double u)
