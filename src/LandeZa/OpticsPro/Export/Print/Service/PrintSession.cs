@@ -105,7 +105,8 @@ namespace LandeZa.OpticsPro.Export.Print.Service
                 // Assumes ProcessingItem was already created for this item, since the event is
                 // raised only by its processing item.
                 var status = printItem.ProcessingItem.Status;
-                if (status == ProcessingItemStatus.DevelopDone || status == ProcessingItemStatus.ExportDone || status == ProcessingItemStatus.Discarded)
+                if (status == ProcessingItemStatus.DevelopDone || status == ProcessingItemStatus.ExportDone || status == ProcessingItemStatus.Discarded
+                    || status == ProcessingItemStatus.Error)
                 {
                     this.RaiseItemProcessed(printItem.ProcessingItem);
                     printItem.ProcessingItemStatusChanged -= this.OnProcessingItemStatusChanged;
