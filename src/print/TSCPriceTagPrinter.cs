@@ -158,7 +158,7 @@ namespace print
                                         columnInfo = "fQuantity";
                                     }
                                 }
-                                if(barCodeContent==""&&qrBarcodeContent==""&&fontSize!=0)
+                                if(printType!="barcode"&&printType!="qrbarcode"&&fontSize!=0)
                                 {
                                     if (columnInfo == "fQuantity")
                                     {
@@ -189,7 +189,7 @@ namespace print
                 Logger.WriteLine(qrBarcode.ToString());
                 if (qrBarcode && qrBarcodeContent.Length > 0)
                 {
-                    string qrCode = "QRCODE " + qrTop.ToString() + "," + qrLeft.ToString() + ",L,5,A,0,M1,S3,\"{0}\n";
+                    string qrCode = "QRCODE " + qrTop.ToString() + "," + qrLeft.ToString() + ",L,5,A,0,M1,S3,\"{0}\"\n";
                     string qrCodePrint = string.Format(qrCode, qrBarcodeContent);
                     Logger.WriteLine(qrCodePrint);
                     sendcommand(qrCodePrint);
@@ -347,7 +347,7 @@ namespace print
                 barcode("300", "170", "EAN13", "50", "1", "0", "2", "2", barCode[0]);
             }
             string[] spQrStr = qrCode.Split('@');
-            string qrCodePrintStr = string.Format("QRCODE 570,50,L,5,A,0,M1,S3,\"{0}\n", spQrStr[0]);
+            string qrCodePrintStr = string.Format("QRCODE 570,50,L,5,A,0,M1,S3,\"{0}\"\n", spQrStr[0]);
             sendcommand(qrCodePrintStr);
 
             sendcommand("DIRECTION 1\n");

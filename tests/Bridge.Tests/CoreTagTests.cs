@@ -58,6 +58,67 @@ namespace Bridge.Tests
         }
 
         [Fact]
+        public void PrintTSCPriceTag_PrintsTheTextRowsAfterABarcodeRow()
+        {
+            string path = System.IO.Path.GetTempFileName();
+            Environment.SetEnvironmentVariable("TSCLIB_OUTPUT", path);
+            string id = Id();
+            string tag = "{\"fontSize\":\"8\",\"top\":0.2,\"left\":0.1,\"printtype\":\"barcode\"}条码$6901234567892"
+                + "@{\"fontSize\":\"10\",\"top\":0.6,\"left\":0.1,\"printtype\":\"text\"}T" + id;
+
+            try
+            {
+                Assert.Equal(true, new print.Print().PrintTSCPriceTag(new object[] { "TSC", tag, 60, 40 }).Result);
+                string text = System.IO.File.ReadAllText(path);
+                Assert.Contains("WINDOWSFONT 40,60,30,0,0,0,\"ARIAL\",\"T" + id + "\"", text);
+                Assert.Contains("BARCODE 70,20,\"EAN13\",50,1,0,2,2,\"6901234567892\"", text);
+            }
+            finally
+            {
+                Environment.SetEnvironmentVariable("TSCLIB_OUTPUT", null);
+            }
+        }
+
+        [Fact]
+        public void PrintTSCPriceTag_ClosesTheQuotedContentOfTheQrCode()
+        {
+            string path = System.IO.Path.GetTempFileName();
+            Environment.SetEnvironmentVariable("TSCLIB_OUTPUT", path);
+            string id = Id();
+            string tag = "{\"fontSize\":\"10\",\"top\":0.2,\"left\":0.1,\"printtype\":\"text\"}T" + id
+                + "@{\"fontSize\":\"8\",\"top\":0.2,\"left\":2.5,\"printtype\":\"qrbarcode\"}码$https://example.com/p/" + id;
+
+            try
+            {
+                Assert.Equal(true, new print.Print().PrintTSCPriceTag(new object[] { "TSC", tag, 60, 40 }).Result);
+                // TSPL: QRCODE x,y,ECC level,cell width,mode,rotation,model,mask,"content"
+                Assert.Contains("QRCODE 280,20,L,5,A,0,M1,S3,\"https://example.com/p/" + id + "\"\n", System.IO.File.ReadAllText(path));
+            }
+            finally
+            {
+                Environment.SetEnvironmentVariable("TSCLIB_OUTPUT", null);
+            }
+        }
+
+        [Fact]
+        public void TSCPriceTagPrinterPrint_ClosesTheQuotedContentOfTheQrCode()
+        {
+            string path = System.IO.Path.GetTempFileName();
+            Environment.SetEnvironmentVariable("TSCLIB_OUTPUT", path);
+            string id = Id();
+
+            try
+            {
+                Assert.True(new print.TSCPriceTagPrinter().Print("TSC", "!A" + id, "", "https://example.com/p/" + id + "@x"));
+                Assert.Contains("QRCODE 570,50,L,5,A,0,M1,S3,\"https://example.com/p/" + id + "\"\n", System.IO.File.ReadAllText(path));
+            }
+            finally
+            {
+                Environment.SetEnvironmentVariable("TSCLIB_OUTPUT", null);
+            }
+        }
+
+        [Fact]
         public void PrintLabelPriceTag_PrintsOnlyTheLabelsOfThreeFields()
         {
             string id = Id();
