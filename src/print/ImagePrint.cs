@@ -159,7 +159,7 @@ namespace Print
                                     }
                                 }
                             }
-                            if (codeStr == "" && fontSize != 0)
+                            if (!printtype.Equals("barcode") && fontSize != 0)
                             {
                                 graph.DrawString(msg, new Font("Arial", fontSize * 2, FontStyle.Bold), Brushes.Black, getSizeByDpi(Math.Abs(left1) / 100.0, PRINT_DPI), getSizeByDpi(Math.Abs(top1) / 100.0, PRINT_DPI));
                             }
@@ -369,7 +369,7 @@ namespace Print
                                     string printtype = li.Substring(li.IndexOf(":") + 2, li.IndexOf("}") - 1 - li.IndexOf(":") - 2);
                                     if (printtype.Equals("barcode"))
                                     {
-                                        string codeStr = msg.Substring(msg.IndexOf("$") + 1, msg.Length - 2);
+                                        string codeStr = msg.Substring(msg.IndexOf("$") + 1);
                                         if (codeStr.Equals("undefined"))
                                         {
                                             retArray[2] = 1;
@@ -466,7 +466,7 @@ namespace Print
                                     printtype = li.Substring(li.IndexOf(":") + 2, li.IndexOf("}") - 1 - li.IndexOf(":") - 2);
                                     if (printtype.Equals("barcode"))
                                     {
-                                        codeStr = msg.Substring(msg.IndexOf("$") + 1, msg.Length - 2);
+                                        codeStr = msg.Substring(msg.IndexOf("$") + 1);
                                         top = top1;
                                         left = left1;
                                     }
@@ -803,7 +803,7 @@ namespace Print
                                     printtype = li.Substring(li.IndexOf(":") + 2, li.IndexOf("}") - 1 - li.IndexOf(":") - 2);
                                     if (printtype.Equals("barcode"))
                                     {
-                                        codeStr = msg.Substring(msg.IndexOf("$") + 1, msg.Length - 2);
+                                        codeStr = msg.Substring(msg.IndexOf("$") + 1);
                                         if (codeStr.Equals("undefined"))
                                         {
                                             codeStrIsUndefined = true;
@@ -1534,7 +1534,7 @@ namespace Print
                                     printtype = li.Substring(li.IndexOf(":") + 2, li.IndexOf("}") - 1 - li.IndexOf(":") - 2);
                                     if (printtype.Equals("barcode"))
                                     {
-                                        codeStr = msg.Substring(msg.IndexOf("$") + 1, msg.Length - 2);
+                                        codeStr = msg.Substring(msg.IndexOf("$") + 1);
                                         if (codeStr.Equals("undefined"))
                                         {
                                             codeStrIsUndefined = true;
@@ -2007,7 +2007,7 @@ namespace Print
                                     printtype = li.Substring(li.IndexOf(":") + 2, li.IndexOf("}") - 1 - li.IndexOf(":") - 2);
                                     if (printtype.Equals("barcode"))
                                     {
-                                        codeStr = msg.Substring(msg.IndexOf("$") + 1, msg.Length - 2);
+                                        codeStr = msg.Substring(msg.IndexOf("$") + 1);
                                         if (codeStr.Equals("undefined"))
                                         {
                                             codeStrIsUndefined = true;

@@ -119,6 +119,38 @@ namespace Bridge.Tests
         }
 
         [Fact]
+        public void XprinterPrintImage_RendersAReceiptWithABarcodeAfterAPrefix()
+        {
+            // the barcode text has two characters before its '$'; the code is what follows it
+            string message = "{\"fontSize\":\"8\",\"top\":0.2,\"left\":0.5,\"printtype\":\"barcode\"}条码$6901234567892\n{\"fontSize\":\"10\",\"top\":1,\"left\":0.5,\"printtype\":\"text\"}芯烨小票";
+
+            object reply = new print.Print().xprinterPrintImage(new object[] { message, "5.8", RawPrinterListener.Queue }).Result;
+
+            Assert.Contains("\"code\":200", (string)reply);
+            byte[] data = printer.WaitFor(d => Core.IndexOf(d, new byte[] { 0x1D, 0x56, 0x42, 0x00 }) >= 0);
+            Assert.Equal(0, Core.IndexOf(data, new byte[] { 0x1B, 0x40, 0x1D, 0x76, 0x30, 0x00 }));
+        }
+
+        [Fact]
+        public void WinposPrintImage_PrintsAReceiptWithABarcodeAfterAPrefix()
+        {
+            Environment.SetEnvironmentVariable("WPT980_PRINTER", "WPT980");
+            string[] before = Core.CompletedJobs("WPT980");
+            string message = "{\"fontSize\":\"8\",\"top\":0.2,\"left\":0.5,\"printtype\":\"barcode\"}条码$6901234567892\n{\"fontSize\":\"10\",\"top\":1,\"left\":0.5,\"printtype\":\"text\"}维戈小票";
+
+            object reply = new print.Print().winposPrintImage(new object[] { message, "5.8" }).Result;
+
+            Assert.Contains("\"code\":200", (string)reply);
+            string[] after = before;
+            for (int i = 0; i < 60 && after.Length == before.Length; i++)
+            {
+                System.Threading.Thread.Sleep(500);
+                after = Core.CompletedJobs("WPT980");
+            }
+            Assert.Single(after.Except(before));
+        }
+
+        [Fact]
         public void PrintLabelPriceTag_PrintsOnlyTheLabelsOfThreeFields()
         {
             string id = Id();
