@@ -44,6 +44,7 @@ namespace Print
 
         public ImagePrint()
         {
+            PRINT_DPI = 0;
             SYSTEM_DPIX = 230;
             SYSTEM_DPIY = 230;
         }

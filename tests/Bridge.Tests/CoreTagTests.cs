@@ -151,6 +151,20 @@ namespace Bridge.Tests
         }
 
         [Fact]
+        public void XprinterPrintImage_AfterAWinposPrintImageStillRendersAtEightyDotsPerCentimetre()
+        {
+            Environment.SetEnvironmentVariable("WPT980_PRINTER", "WPT980");
+            string message = "{\"fontSize\":\"10\",\"top\":1,\"left\":0.5,\"printtype\":\"text\"}小票";
+            new print.Print().winposPrintImage(new object[] { message, "5.8" }).Wait();
+
+            new print.Print().xprinterPrintImage(new object[] { message, "5.8", RawPrinterListener.Queue }).Wait();
+
+            byte[] data = printer.WaitFor(d => Core.IndexOf(d, new byte[] { 0x1D, 0x56, 0x42, 0x00 }) >= 0);
+            // 5.8 cm at 80 dots per cm: 464 dots, 58 bytes a row, whichever printer printed before
+            Assert.Equal(58, data[6] + 256 * data[7]);
+        }
+
+        [Fact]
         public void PrintLabelPriceTag_PrintsOnlyTheLabelsOfThreeFields()
         {
             string id = Id();
