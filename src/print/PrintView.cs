@@ -154,10 +154,6 @@ namespace  Print
 			{
 				xNode = null;
 				xdoc = null;
-				if ( page != null )
-				{
-					page.Dispose();
-				}
 			}
 		}
 
@@ -246,10 +242,6 @@ namespace  Print
 			{
 				xNode = null;
 				xdoc = null;
-				if ( page != null )
-				{
-					page.Dispose();
-				}
 			}
 		}
         
@@ -263,7 +255,7 @@ namespace  Print
 		private bool printXmlData(string datapath,XmlDocument xmldoc,DataSet[] dss)
 		{
 			int offset = 0;
-			string fieldname,xmlfieldname;
+			string fieldname,xmlfieldname,xmlfilename;
 			NameValueCollection nvl = new NameValueCollection();
 			XmlNode topNode,subNode;
 			XmlNodeList subList;
@@ -274,7 +266,7 @@ namespace  Print
 			try
 			{
 				offset	=	datapath.LastIndexOf("\\");
-				xmlfieldname	=	datapath.Substring(offset+=1);
+				xmlfilename	=	datapath.Substring(offset+=1);
 				datapath		=	datapath.Substring(0,offset);
 					
 				topNode = xmldoc.SelectSingleNode("report/list");				
@@ -287,6 +279,7 @@ namespace  Print
 					for(int i=0;i<topNode.ChildNodes.Count;i++)
 					{
 						dt = new DataTable();
+						nvl.Clear();
 						subNode = xmldoc.SelectSingleNode("report/list/table[@id='"+i+"']");
 						subList = subNode.ChildNodes;
 						foreach(XmlNode xn in subList)
@@ -309,7 +302,7 @@ namespace  Print
 							dt.Rows.Add(dr);
 						}
 						ds.Tables.Add(dt);
-						ds.WriteXml(datapath+i+xmlfieldname,XmlWriteMode.IgnoreSchema);
+						ds.WriteXml(datapath+i+xmlfilename,XmlWriteMode.IgnoreSchema);
 						ds.Tables.Clear();
 					}
 				}
@@ -383,10 +376,6 @@ namespace  Print
 			finally
 			{
 				xnode = null;
-				if ( page != null )
-				{
-					page.Dispose();
-				}
 			}
 		}
 
@@ -587,10 +576,6 @@ namespace  Print
 			{
 				xNode = null;
 				xdoc = null;
-				if ( page != null )
-				{
-					page.Dispose();
-				}
 			}
 		}
 
@@ -651,10 +636,6 @@ namespace  Print
 			finally
 			{
 				xnode = null;
-				if ( page != null )
-				{
-					page.Dispose();
-				}
 			}
 		}
 
