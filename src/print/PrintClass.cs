@@ -152,15 +152,15 @@ namespace print
 			decimal ticket = 0m, creditcard = 0m, credit = 0m, zffs8 = 0m, cash = 0m;
 			foreach (DataRow rowDr in tmpFlow.Tables[0].Rows)
 			{
-				if (rowDr["券"] != null && Operators.ConditionalCompareObjectGreater(rowDr["券"], ticket, false))
+				if (rowDr["券"] != DBNull.Value && Operators.ConditionalCompareObjectGreater(rowDr["券"], ticket, false))
 				{
 					ticket = Conversions.ToDecimal(rowDr["券"]);
 				}
-				if (rowDr["刷卡"] != null && Operators.ConditionalCompareObjectGreater(rowDr["刷卡"], creditcard, false))
+				if (rowDr["刷卡"] != DBNull.Value && Operators.ConditionalCompareObjectGreater(rowDr["刷卡"], creditcard, false))
 				{
 					creditcard = Conversions.ToDecimal(rowDr["刷卡"]);
 				}
-				if (rowDr["储值卡"] != null && Operators.ConditionalCompareObjectGreater(rowDr["储值卡"], credit, false))
+				if (rowDr["储值卡"] != DBNull.Value && Operators.ConditionalCompareObjectGreater(rowDr["储值卡"], credit, false))
 				{
 					credit = Conversions.ToDecimal(rowDr["储值卡"]);
 				}
