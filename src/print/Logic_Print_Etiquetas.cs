@@ -195,8 +195,8 @@ namespace Print
                 // example, a 30-character name prints as 21 characters plus 9.
                 if (nameProduct.Length > 21)
                 {
-                    nameProduct = _labelTienda.Nombre_producto.Substring(0, 21);
-                    nameProduct2 = _labelTienda.Nombre_producto.Substring(21);
+                    nameProduct = _labelTienda.Nombre_producto.Substring(0, 21).ToUpper();
+                    nameProduct2 = _labelTienda.Nombre_producto.Substring(21).ToUpper();
                 }
 
                 //Descripción
@@ -224,13 +224,13 @@ namespace Print
                     desc += _labelTienda.Atributo1_concepto.Substring(0, 1) + ": " + _labelTienda.Atributo1_valor;
 
                 if (_labelTienda.Atributo2_concepto != null && _labelTienda.Atributo2_valor != null && _labelTienda.Atributo2_concepto != "" && _labelTienda.Atributo2_valor != "")
-                    desc += ", " + _labelTienda.Atributo2_concepto.Substring(0, 1) + ": " + _labelTienda.Atributo2_valor;
+                    desc += (desc == "" ? "" : ", ") + _labelTienda.Atributo2_concepto.Substring(0, 1) + ": " + _labelTienda.Atributo2_valor;
 
                 if (_labelTienda.Atributo3_concepto != null && _labelTienda.Atributo3_valor != null && _labelTienda.Atributo3_concepto != "" && _labelTienda.Atributo3_valor != "")
-                    desc += ", " + _labelTienda.Atributo3_concepto.Substring(0, 1) + ": " + _labelTienda.Atributo3_valor;
+                    desc += (desc == "" ? "" : ", ") + _labelTienda.Atributo3_concepto.Substring(0, 1) + ": " + _labelTienda.Atributo3_valor;
 
                 if (_labelTienda.Atributo4_concepto != null && _labelTienda.Atributo4_valor != null && _labelTienda.Atributo4_concepto != "" && _labelTienda.Atributo4_valor != "")
-                    desc += ", " + _labelTienda.Atributo4_concepto.Substring(0, 1) + ": " + _labelTienda.Atributo4_valor;
+                    desc += (desc == "" ? "" : ", ") + _labelTienda.Atributo4_concepto.Substring(0, 1) + ": " + _labelTienda.Atributo4_valor;
 
 
                 // The season is appended after a dash whenever it is not null, e.g. "T: M, C: Rojo
