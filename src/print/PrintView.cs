@@ -154,6 +154,10 @@ namespace  Print
 			{
 				xNode = null;
 				xdoc = null;
+				if ( page != null )
+				{
+					page.Dispose();
+				}
 			}
 		}
 
@@ -242,6 +246,10 @@ namespace  Print
 			{
 				xNode = null;
 				xdoc = null;
+				if ( page != null )
+				{
+					page.Dispose();
+				}
 			}
 		}
         
@@ -376,6 +384,10 @@ namespace  Print
 			finally
 			{
 				xnode = null;
+				if ( page != null )
+				{
+					page.Dispose();
+				}
 			}
 		}
 
@@ -576,6 +588,10 @@ namespace  Print
 			{
 				xNode = null;
 				xdoc = null;
+				if ( page != null )
+				{
+					page.Dispose();
+				}
 			}
 		}
 
@@ -636,6 +652,10 @@ namespace  Print
 			finally
 			{
 				xnode = null;
+				if ( page != null )
+				{
+					page.Dispose();
+				}
 			}
 		}
 
