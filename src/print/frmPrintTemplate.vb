@@ -70,6 +70,9 @@ Public Class frmPrintTemplate
         Try
             Dim strFile As String
             If TabControl1.SelectedIndex = 0 Then
+                ' The Custom list also routes here while this tab is active; with the General set
+                ' empty nothing is selected and nothing is previewed.
+                If lstGeneral.SelectedItem Is Nothing Then Exit Sub
                 strFile = Convert.ToString(Application.StartupPath & "\Templates\General\" & lstGeneral.SelectedItem.ToString)
                 ' A name whose file is gone is skipped silently, and the previous preview stays.
                 If Not IO.File.Exists(strFile) Then Exit Sub
@@ -244,9 +247,11 @@ Public Class frmPrintTemplate
                     If MessageBox.Show("目标文件已经存在，是否替换？", "添加到普通模板集中", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = Windows.Forms.DialogResult.Yes Then
                         ' The old file is deleted first because File.Copy without overwrite throws
                         ' when the target exists. Answering No leaves both folders unchanged and
-                        ' shows no success message.
-                        File.Delete(sTargetPath)
-                        File.Copy(txtFileName.Text, sTargetPath)
+                        ' shows no success message. A file that already is the target is kept as it is.
+                        If String.Compare(Path.GetFullPath(txtFileName.Text), Path.GetFullPath(sTargetPath), True) <> 0 Then
+                            File.Delete(sTargetPath)
+                            File.Copy(txtFileName.Text, sTargetPath)
+                        End If
                     Else
                         Exit Sub
                     End If
@@ -259,8 +264,10 @@ Public Class frmPrintTemplate
                     File.Copy(txtFileName.Text, sTargetPath)
                 Else
                     If MessageBox.Show("目标文件已经存在，是否替换？", "添加到自定义模板集中", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = Windows.Forms.DialogResult.Yes Then
-                        File.Delete(sTargetPath)
-                        File.Copy(txtFileName.Text, sTargetPath)
+                        If String.Compare(Path.GetFullPath(txtFileName.Text), Path.GetFullPath(sTargetPath), True) <> 0 Then
+                            File.Delete(sTargetPath)
+                            File.Copy(txtFileName.Text, sTargetPath)
+                        End If
                     Else
                         Exit Sub
                     End If

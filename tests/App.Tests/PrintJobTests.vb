@@ -255,6 +255,58 @@ Public Class PrintJobTests
                End Sub)
     End Sub
 
+    ''' <summary>A file added to the set it already lies in, the replacement confirmed, stays there.</summary>
+    <Fact>
+    Public Sub Templates_AddAFileAlreadyInItsSet()
+        Ui.Run(Sub()
+                   Dim target As String = Templates("General", "测试通用.mxt")
+                   File.Copy(Templates("default.mxt"), target, True)
+                   Dim script As New DialogScript
+                   script.On(Of frmPrintTemplate)(Sub(f)
+                                                      Ctl(Of TabControl)(f, "TabControl1").SelectedIndex = 2
+                                                      Ctl(Of TextBox)(f, "txtFileName").Text = target
+                                                      Ctl(Of RadioButton)(f, "rdoGeneral").Checked = True
+                                                      Ctl(Of Button)(f, "btnAddToTemplate").PerformClick()
+                                                      Ctl(Of Button)(f, "btnCancel").PerformClick()
+                                                  End Sub).Answer(DialogResult.Yes).Answer(DialogResult.OK)
+                   Try
+                       Using dlg As New frmPrintTemplate
+                           dlg.ShowDialog()
+                       End Using
+                       Assert.Equal({"目标文件已经存在，是否替换？", "打印模板添加成功！"}, script.Messages)
+                       Assert.True(File.Exists(target))
+                   Finally
+                       File.Delete(target)
+                       script.Dispose()
+                   End Try
+               End Sub)
+    End Sub
+
+    ''' <summary>With the General set empty and templates in the Custom set, the dialog opens without an error.</summary>
+    <Fact>
+    Public Sub Templates_OpenWithAnEmptyGeneralSet()
+        Ui.Run(Sub()
+                   Dim aside As String = Templates(Path.GetRandomFileName())
+                   Dim custom As String = Templates("Custom", "测试模板.mxt")
+                   Directory.Move(Templates("General"), aside)
+                   Directory.CreateDirectory(Templates("General"))
+                   File.Copy(Templates("default.mxt"), custom, True)
+                   Dim script As New DialogScript
+                   script.On(Of frmPrintTemplate)(Sub(f) Ctl(Of Button)(f, "btnCancel").PerformClick())
+                   Try
+                       Using dlg As New frmPrintTemplate
+                           dlg.ShowDialog()
+                       End Using
+                       Assert.Empty(script.Messages)
+                   Finally
+                       File.Delete(custom)
+                       Directory.Delete(Templates("General"))
+                       Directory.Move(aside, Templates("General"))
+                       script.Dispose()
+                   End Try
+               End Sub)
+    End Sub
+
     ''' <summary>New, Save As (a file the template dialog can open), Save, Close; a map document opened and saved.</summary>
     <Fact>
     Public Sub Templates_NewSaveAsSaveCloseAndMapDocument()
