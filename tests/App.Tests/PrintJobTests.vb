@@ -72,6 +72,12 @@ Public Class PrintJobTests
         GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(layout, {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
     End Sub
 
+    ''' <summary>The Enter key typed in a control: the control and then its form handle it as a typed key.</summary>
+    Private Shared Sub PressEnter(ByVal c As Control)
+        Dim m As Message = Message.Create(c.Handle, &H100, New IntPtr(Keys.Enter), IntPtr.Zero)
+        c.PreProcessMessage(m)
+    End Sub
+
     Private Shared Sub Finish(ByVal view As FrmPrintView, ByVal script As DialogScript)
         Pump()
         Assert.Equal("", String.Join(vbLf, script.Errors))
@@ -127,6 +133,22 @@ Public Class PrintJobTests
                    Dim digits As String = current.ToString("#")
                    Dim expected As String = If(digits.EndsWith("00"), digits, digits.Substring(0, Math.Max(0, digits.Length - 2)) & "50")
                    Assert.Equal(expected, shown)
+                   Finish(view, script)
+               End Sub)
+    End Sub
+
+    ''' <summary>Enter in the print selection accepts it, as OK does.</summary>
+    <Fact>
+    Public Sub PrintPreview_EnterAcceptsTheSelection()
+        Ui.Run(Sub()
+                   Dim script As New DialogScript
+                   script.On(Of frmPrintSelect)(Sub(f)
+                                                    Ctl(Of ComboBox)(f, "cboPrintScale").Text = "1000"
+                                                    Ctl(Of RadioButton)(f, "rdoTemplate").Checked = True
+                                                    PressEnter(Ctl(Of ComboBox)(f, "cboPrintScale"))
+                                                End Sub).On(Of frmPrintTemplate)(Sub(f) Ctl(Of Button)(f, "btnCancel").PerformClick())
+                   Dim view As FrmPrintView = OpenView(script)
+                   Assert.Contains("1:1000", Texts(Layout(view)))
                    Finish(view, script)
                End Sub)
     End Sub
