@@ -8,7 +8,8 @@ Imports System.Runtime.InteropServices
 
 Namespace Print
 ''' <summary>
-''' Edits the text element passed in, in place; TextElement returns that same reference.
+''' Edits the text element passed in, in place; TextElement returns that same reference. With none
+''' passed in, OK or Apply makes a new one, which TextElement then returns.
 ''' </summary>
 Public Class frmInputText
 
@@ -91,6 +92,7 @@ Public Class frmInputText
 
     Public Sub ApplySettings()
         Try
+            If m_TextElement Is Nothing Then m_TextElement = New TextElementClass()
             Dim p_Color As IRgbColor = New RgbColor
             Dim p_FormattedTextSymbol As IFormattedTextSymbol = New TextSymbol
             Dim p_SymbolCollElement As ISymbolCollectionElement = TryCast(m_TextElement, ISymbolCollectionElement)

@@ -450,6 +450,24 @@ Public Class PrintJobTests
                End Sub)
     End Sub
 
+    ''' <summary>The text dialog opened with no element makes one with the typed text.</summary>
+    <Fact>
+    Public Sub AddText_DialogWithoutAnElementMakesOne()
+        Ui.Run(Sub()
+                   Dim script As New DialogScript
+                   script.On(Of frmInputText)(Sub(f)
+                                                  Ctl(Of TextBox)(f, "txtInputText").Text = "新增文字"
+                                                  Ctl(Of Button)(f, "btnOK").PerformClick()
+                                              End Sub)
+                   Using dlg As New frmInputText(Nothing, Nothing)
+                       Assert.Equal(DialogResult.OK, dlg.ShowDialog())
+                       Assert.Equal("新增文字", dlg.TextElement.Text)
+                   End Using
+                   Assert.Empty(script.Messages)
+                   script.Dispose()
+               End Sub)
+    End Sub
+
     <Fact>
     Public Sub Legend_ThenFinishPrintView()
         Ui.Run(Sub()
