@@ -280,7 +280,7 @@ Public Class frmPrintSetup
                 ' straight to FormID, so the order of the cboMapPageSize items decides which page
                 ' form is set.
                 If cboMapPageSize.SelectedIndex = cboMapPageSize.Items.Count - 1 Then
-                    PageViewCtl.Page.PutCustomSize(Convert.ToDouble(txtMapPageLength.Text), Convert.ToDouble(txtMapPageWidth.Text))
+                    PageViewCtl.Page.PutCustomSize(Convert.ToDouble(txtMapPageWidth.Text), Convert.ToDouble(txtMapPageLength.Text))
                     PageViewCtl.Page.QuerySize(m_dblWidth, m_dblHeight)
                 Else
                     PageViewCtl.Page.FormID = Convert.ToInt16(cboMapPageSize.SelectedIndex)
