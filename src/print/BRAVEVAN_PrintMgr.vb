@@ -311,6 +311,7 @@ Namespace Print
             pTextSymbol.VerticalAlignment = esriTextVerticalAlignment.esriTVACenter
             If Not m_pFeatureCursor Is Nothing Then
                 pFeature = m_pFeatureCursor.NextFeature
+                If pFeature Is Nothing Then Exit Sub
                 ' Only point features are labeled; for any other geometry type the cursor is not
                 ' read further.
                 Select Case pFeature.Shape.GeometryType
