@@ -85,6 +85,7 @@ Public Class BRAVEVAN_PrintAddTextOperator
                 ' The control is redrawn so the new element shows at once.
                 m_PrintMap.Refresh()
             End If
+            fiInputText.Dispose()
 
         Catch ex As Exception
             ' Errors are reported and not rethrown, so a failed click leaves the tool active.
