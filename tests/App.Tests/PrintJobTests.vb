@@ -72,6 +72,12 @@ Public Class PrintJobTests
         GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(layout, {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
     End Sub
 
+    ''' <summary>The Enter key typed in a control: the control and then its form handle it as a typed key.</summary>
+    Private Shared Sub PressEnter(ByVal c As Control)
+        Dim m As Message = Message.Create(c.Handle, &H100, New IntPtr(Keys.Enter), IntPtr.Zero)
+        c.PreProcessMessage(m)
+    End Sub
+
     Private Shared Sub Finish(ByVal view As FrmPrintView, ByVal script As DialogScript)
         Pump()
         Assert.Equal("", String.Join(vbLf, script.Errors))
@@ -127,6 +133,22 @@ Public Class PrintJobTests
                    Dim digits As String = current.ToString("#")
                    Dim expected As String = If(digits.EndsWith("00"), digits, digits.Substring(0, Math.Max(0, digits.Length - 2)) & "50")
                    Assert.Equal(expected, shown)
+                   Finish(view, script)
+               End Sub)
+    End Sub
+
+    ''' <summary>Enter in the print selection accepts it, as OK does.</summary>
+    <Fact>
+    Public Sub PrintPreview_EnterAcceptsTheSelection()
+        Ui.Run(Sub()
+                   Dim script As New DialogScript
+                   script.On(Of frmPrintSelect)(Sub(f)
+                                                    Ctl(Of ComboBox)(f, "cboPrintScale").Text = "1000"
+                                                    Ctl(Of RadioButton)(f, "rdoTemplate").Checked = True
+                                                    PressEnter(Ctl(Of ComboBox)(f, "cboPrintScale"))
+                                                End Sub).On(Of frmPrintTemplate)(Sub(f) Ctl(Of Button)(f, "btnCancel").PerformClick())
+                   Dim view As FrmPrintView = OpenView(script)
+                   Assert.Contains("1:1000", Texts(Layout(view)))
                    Finish(view, script)
                End Sub)
     End Sub
@@ -255,6 +277,58 @@ Public Class PrintJobTests
                End Sub)
     End Sub
 
+    ''' <summary>A file added to the set it already lies in, the replacement confirmed, stays there.</summary>
+    <Fact>
+    Public Sub Templates_AddAFileAlreadyInItsSet()
+        Ui.Run(Sub()
+                   Dim target As String = Templates("General", "测试通用.mxt")
+                   File.Copy(Templates("default.mxt"), target, True)
+                   Dim script As New DialogScript
+                   script.On(Of frmPrintTemplate)(Sub(f)
+                                                      Ctl(Of TabControl)(f, "TabControl1").SelectedIndex = 2
+                                                      Ctl(Of TextBox)(f, "txtFileName").Text = target
+                                                      Ctl(Of RadioButton)(f, "rdoGeneral").Checked = True
+                                                      Ctl(Of Button)(f, "btnAddToTemplate").PerformClick()
+                                                      Ctl(Of Button)(f, "btnCancel").PerformClick()
+                                                  End Sub).Answer(DialogResult.Yes).Answer(DialogResult.OK)
+                   Try
+                       Using dlg As New frmPrintTemplate
+                           dlg.ShowDialog()
+                       End Using
+                       Assert.Equal({"目标文件已经存在，是否替换？", "打印模板添加成功！"}, script.Messages)
+                       Assert.True(File.Exists(target))
+                   Finally
+                       File.Delete(target)
+                       script.Dispose()
+                   End Try
+               End Sub)
+    End Sub
+
+    ''' <summary>With the General set empty and templates in the Custom set, the dialog opens without an error.</summary>
+    <Fact>
+    Public Sub Templates_OpenWithAnEmptyGeneralSet()
+        Ui.Run(Sub()
+                   Dim aside As String = Templates(Path.GetRandomFileName())
+                   Dim custom As String = Templates("Custom", "测试模板.mxt")
+                   Directory.Move(Templates("General"), aside)
+                   Directory.CreateDirectory(Templates("General"))
+                   File.Copy(Templates("default.mxt"), custom, True)
+                   Dim script As New DialogScript
+                   script.On(Of frmPrintTemplate)(Sub(f) Ctl(Of Button)(f, "btnCancel").PerformClick())
+                   Try
+                       Using dlg As New frmPrintTemplate
+                           dlg.ShowDialog()
+                       End Using
+                       Assert.Empty(script.Messages)
+                   Finally
+                       File.Delete(custom)
+                       Directory.Delete(Templates("General"))
+                       Directory.Move(aside, Templates("General"))
+                       script.Dispose()
+                   End Try
+               End Sub)
+    End Sub
+
     ''' <summary>New, Save As (a file the template dialog can open), Save, Close; a map document opened and saved.</summary>
     <Fact>
     Public Sub Templates_NewSaveAsSaveCloseAndMapDocument()
@@ -373,6 +447,24 @@ Public Class PrintJobTests
                    Assert.Contains("修改文字", Texts(layoutCtl))
                    Assert.DoesNotContain("新增文字", Texts(layoutCtl))
                    Finish(view, script)
+               End Sub)
+    End Sub
+
+    ''' <summary>The text dialog opened with no element makes one with the typed text.</summary>
+    <Fact>
+    Public Sub AddText_DialogWithoutAnElementMakesOne()
+        Ui.Run(Sub()
+                   Dim script As New DialogScript
+                   script.On(Of frmInputText)(Sub(f)
+                                                  Ctl(Of TextBox)(f, "txtInputText").Text = "新增文字"
+                                                  Ctl(Of Button)(f, "btnOK").PerformClick()
+                                              End Sub)
+                   Using dlg As New frmInputText(Nothing, Nothing)
+                       Assert.Equal(DialogResult.OK, dlg.ShowDialog())
+                       Assert.Equal("新增文字", dlg.TextElement.Text)
+                   End Using
+                   Assert.Empty(script.Messages)
+                   script.Dispose()
                End Sub)
     End Sub
 
