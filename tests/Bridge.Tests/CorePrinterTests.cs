@@ -209,7 +209,7 @@ namespace Bridge.Tests
         [Fact]
         public void XprinterPrintImage_SendsTheRenderedReceiptAsARasterImage()
         {
-            string message = "{\"fontSize\":\"10\",\"top\":1,\"left\":0.5,\"printtype\":\"text\"}芯烨小票\n{\"fontSize\":\"8\",\"top\":2,\"left\":0.5,\"printtype\":\"text\"}合计 12.00";
+            string message = "{\"fontSize\":\"10\",\"top\":1,\"left\":0.5,\"printtype\":\"text\"}芯烨小票\n{\"fontSize\":\"8\",\"top\":2,\"left\":0.5,\"printtype\":\"text\"}合计 12.00\n{\"fontSize\":\"8\",\"top\":3,\"left\":0.5,\"printtype\":\"barcode\"}条码$6901234567892";
 
             object reply = new print.Print().xprinterPrintImage(new object[] { message, "5.8", RawPrinterListener.Queue }).Result;
 
@@ -228,7 +228,7 @@ namespace Bridge.Tests
         {
             Environment.SetEnvironmentVariable("WPT980_PRINTER", "WPT980");
             string[] before = Core.CompletedJobs("WPT980");
-            string message = "{\"fontSize\":\"10\",\"top\":1,\"left\":0.5,\"printtype\":\"text\"}维戈小票\n{\"fontSize\":\"8\",\"top\":2,\"left\":0.5,\"printtype\":\"text\"}合计 8.00";
+            string message = "{\"fontSize\":\"10\",\"top\":1,\"left\":0.5,\"printtype\":\"text\"}维戈小票\n{\"fontSize\":\"8\",\"top\":2,\"left\":0.5,\"printtype\":\"text\"}合计 8.00\n{\"fontSize\":\"8\",\"top\":3,\"left\":0.5,\"printtype\":\"barcode\"}条码$6901234567892";
 
             object reply = new print.Print().winposPrintImage(new object[] { message, "5.8" }).Result;
 

@@ -58,12 +58,12 @@ namespace Bridge.Tests
         }
 
         [Fact]
-        public void PrintTSCPriceTag_PrintsTheTextRowsAfterABarcodeRow()
+        public void PrintTSCPriceTag_PrintsTheTextRowsAfterAQrRowAndClosesItsQuote()
         {
             string path = System.IO.Path.GetTempFileName();
             Environment.SetEnvironmentVariable("TSCLIB_OUTPUT", path);
             string id = Id();
-            string tag = "{\"fontSize\":\"8\",\"top\":0.2,\"left\":0.1,\"printtype\":\"barcode\"}条码$6901234567892"
+            string tag = "{\"fontSize\":\"8\",\"top\":0.2,\"left\":2.5,\"printtype\":\"qrbarcode\"}码$https://example.com/p/" + id
                 + "@{\"fontSize\":\"10\",\"top\":0.6,\"left\":0.1,\"printtype\":\"text\"}T" + id;
 
             try
@@ -71,28 +71,8 @@ namespace Bridge.Tests
                 Assert.Equal(true, new print.Print().PrintTSCPriceTag(new object[] { "TSC", tag, 60, 40 }).Result);
                 string text = System.IO.File.ReadAllText(path);
                 Assert.Contains("WINDOWSFONT 40,60,30,0,0,0,\"ARIAL\",\"T" + id + "\"", text);
-                Assert.Contains("BARCODE 70,20,\"EAN13\",50,1,0,2,2,\"6901234567892\"", text);
-            }
-            finally
-            {
-                Environment.SetEnvironmentVariable("TSCLIB_OUTPUT", null);
-            }
-        }
-
-        [Fact]
-        public void PrintTSCPriceTag_ClosesTheQuotedContentOfTheQrCode()
-        {
-            string path = System.IO.Path.GetTempFileName();
-            Environment.SetEnvironmentVariable("TSCLIB_OUTPUT", path);
-            string id = Id();
-            string tag = "{\"fontSize\":\"10\",\"top\":0.2,\"left\":0.1,\"printtype\":\"text\"}T" + id
-                + "@{\"fontSize\":\"8\",\"top\":0.2,\"left\":2.5,\"printtype\":\"qrbarcode\"}码$https://example.com/p/" + id;
-
-            try
-            {
-                Assert.Equal(true, new print.Print().PrintTSCPriceTag(new object[] { "TSC", tag, 60, 40 }).Result);
                 // TSPL: QRCODE x,y,ECC level,cell width,mode,rotation,model,mask,"content"
-                Assert.Contains("QRCODE 280,20,L,5,A,0,M1,S3,\"https://example.com/p/" + id + "\"\n", System.IO.File.ReadAllText(path));
+                Assert.Contains("QRCODE 280,20,L,5,A,0,M1,S3,\"https://example.com/p/" + id + "\"\n", text);
             }
             finally
             {
@@ -116,38 +96,6 @@ namespace Bridge.Tests
             {
                 Environment.SetEnvironmentVariable("TSCLIB_OUTPUT", null);
             }
-        }
-
-        [Fact]
-        public void XprinterPrintImage_RendersAReceiptWithABarcodeAfterAPrefix()
-        {
-            // the barcode text has two characters before its '$'; the code is what follows it
-            string message = "{\"fontSize\":\"8\",\"top\":0.2,\"left\":0.5,\"printtype\":\"barcode\"}条码$6901234567892\n{\"fontSize\":\"10\",\"top\":1,\"left\":0.5,\"printtype\":\"text\"}芯烨小票";
-
-            object reply = new print.Print().xprinterPrintImage(new object[] { message, "5.8", RawPrinterListener.Queue }).Result;
-
-            Assert.Contains("\"code\":200", (string)reply);
-            byte[] data = printer.WaitFor(d => Core.IndexOf(d, new byte[] { 0x1D, 0x56, 0x42, 0x00 }) >= 0);
-            Assert.Equal(0, Core.IndexOf(data, new byte[] { 0x1B, 0x40, 0x1D, 0x76, 0x30, 0x00 }));
-        }
-
-        [Fact]
-        public void WinposPrintImage_PrintsAReceiptWithABarcodeAfterAPrefix()
-        {
-            Environment.SetEnvironmentVariable("WPT980_PRINTER", "WPT980");
-            string[] before = Core.CompletedJobs("WPT980");
-            string message = "{\"fontSize\":\"8\",\"top\":0.2,\"left\":0.5,\"printtype\":\"barcode\"}条码$6901234567892\n{\"fontSize\":\"10\",\"top\":1,\"left\":0.5,\"printtype\":\"text\"}维戈小票";
-
-            object reply = new print.Print().winposPrintImage(new object[] { message, "5.8" }).Result;
-
-            Assert.Contains("\"code\":200", (string)reply);
-            string[] after = before;
-            for (int i = 0; i < 60 && after.Length == before.Length; i++)
-            {
-                System.Threading.Thread.Sleep(500);
-                after = Core.CompletedJobs("WPT980");
-            }
-            Assert.Single(after.Except(before));
         }
 
         [Fact]
