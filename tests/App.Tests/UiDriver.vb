@@ -190,7 +190,13 @@ Public Class DialogScript
             SyncLock m_Steps
                 If m_Steps.Count = 0 Then Continue While
                 Dim head As [Step] = m_Steps.Peek()
-                Dim forms As Form() = Application.OpenForms.Cast(Of Form)().ToArray()
+                Dim forms As Form()
+                Try
+                    forms = Application.OpenForms.Cast(Of Form)().ToArray()
+                Catch ex As InvalidOperationException
+                    ' The UI thread opened or closed a form while this thread read the list: look again.
+                    Continue While
+                End Try
                 For i As Integer = forms.Length - 1 To 0 Step -1
                     Dim f As Form = forms(i)
                     If f.IsHandleCreated AndAlso f.Visible AndAlso Not m_Done.Contains(f) AndAlso head.Match(f) Then
