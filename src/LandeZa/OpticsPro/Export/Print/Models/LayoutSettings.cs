@@ -646,7 +646,7 @@ namespace LandeZa.OpticsPro.Export.Print.Models
             
             CalculateMaxMargin();
          
-            if (ValidateHorizontalMargins() | ValidateVerticalMargins())
+            if (!ValidateHorizontalMargins() | !ValidateVerticalMargins())
             {
                 RaiseEvent(MarginChanged);
             }
