@@ -22,6 +22,22 @@ namespace Bridge.Tests
             return Guid.NewGuid().ToString("N").Substring(0, 8).ToUpper();
         }
 
+        /// <summary>Runs print with the TSC library writing to a file of its own (TSCLIB_OUTPUT); returns what it wrote.</summary>
+        private static string TscOutput(Action print)
+        {
+            string path = System.IO.Path.GetTempFileName();
+            Environment.SetEnvironmentVariable("TSCLIB_OUTPUT", path);
+            try
+            {
+                print();
+                return System.IO.File.ReadAllText(path);
+            }
+            finally
+            {
+                Environment.SetEnvironmentVariable("TSCLIB_OUTPUT", null);
+            }
+        }
+
         [Fact]
         public void PrintPriceTag_PrintsOnlyTheTagsOfTwoFields()
         {
@@ -60,42 +76,25 @@ namespace Bridge.Tests
         [Fact]
         public void PrintTSCPriceTag_PrintsTheTextRowsAfterAQrRowAndClosesItsQuote()
         {
-            string path = System.IO.Path.GetTempFileName();
-            Environment.SetEnvironmentVariable("TSCLIB_OUTPUT", path);
             string id = Id();
             string tag = "{\"fontSize\":\"8\",\"top\":0.2,\"left\":2.5,\"printtype\":\"qrbarcode\"}码$https://example.com/p/" + id
                 + "@{\"fontSize\":\"10\",\"top\":0.6,\"left\":0.1,\"printtype\":\"text\"}T" + id;
 
-            try
-            {
-                Assert.Equal(true, new print.Print().PrintTSCPriceTag(new object[] { "TSC", tag, 60, 40 }).Result);
-                string text = System.IO.File.ReadAllText(path);
-                Assert.Contains("WINDOWSFONT 40,60,30,0,0,0,\"ARIAL\",\"T" + id + "\"", text);
-                // TSPL: QRCODE x,y,ECC level,cell width,mode,rotation,model,mask,"content"
-                Assert.Contains("QRCODE 280,20,L,5,A,0,M1,S3,\"https://example.com/p/" + id + "\"\n", text);
-            }
-            finally
-            {
-                Environment.SetEnvironmentVariable("TSCLIB_OUTPUT", null);
-            }
+            string text = TscOutput(() => Assert.Equal(true, new print.Print().PrintTSCPriceTag(new object[] { "TSC", tag, 60, 40 }).Result));
+
+            Assert.Contains("WINDOWSFONT 40,60,30,0,0,0,\"ARIAL\",\"T" + id + "\"", text);
+            // TSPL: QRCODE x,y,ECC level,cell width,mode,rotation,model,mask,"content"
+            Assert.Contains("QRCODE 280,20,L,5,A,0,M1,S3,\"https://example.com/p/" + id + "\"\n", text);
         }
 
         [Fact]
         public void TSCPriceTagPrinterPrint_ClosesTheQuotedContentOfTheQrCode()
         {
-            string path = System.IO.Path.GetTempFileName();
-            Environment.SetEnvironmentVariable("TSCLIB_OUTPUT", path);
             string id = Id();
 
-            try
-            {
-                Assert.True(new print.TSCPriceTagPrinter().Print("TSC", "!A" + id, "", "https://example.com/p/" + id + "@x"));
-                Assert.Contains("QRCODE 570,50,L,5,A,0,M1,S3,\"https://example.com/p/" + id + "\"\n", System.IO.File.ReadAllText(path));
-            }
-            finally
-            {
-                Environment.SetEnvironmentVariable("TSCLIB_OUTPUT", null);
-            }
+            string text = TscOutput(() => Assert.True(new print.TSCPriceTagPrinter().Print("TSC", "!A" + id, "", "https://example.com/p/" + id + "@x")));
+
+            Assert.Contains("QRCODE 570,50,L,5,A,0,M1,S3,\"https://example.com/p/" + id + "\"\n", text);
         }
 
         [Fact]

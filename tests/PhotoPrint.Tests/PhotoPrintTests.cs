@@ -28,6 +28,24 @@ public class PhotoPrintTests
         }
     }
 
+    // Answers one request on 127.0.0.1: a 60x40 JPEG at /photo.jpg, 404 for any other path.
+    static HttpListener ServePhoto(int port)
+    {
+        var stream = new MemoryStream();
+        new System.Drawing.Bitmap(60, 40).Save(stream, System.Drawing.Imaging.ImageFormat.Jpeg);
+        var listener = new HttpListener();
+        listener.Prefixes.Add("http://127.0.0.1:" + port + "/");
+        listener.Start();
+        new Thread(() =>
+        {
+            var context = listener.GetContext();
+            if (context.Request.Url.AbsolutePath == "/photo.jpg") context.Response.OutputStream.Write(stream.ToArray(), 0, (int)stream.Length);
+            else context.Response.StatusCode = 404;
+            context.Response.Close();
+        }).Start();
+        return listener;
+    }
+
     [Fact]
     public void Printers_ListsThePdfQueue()
     {
@@ -63,18 +81,7 @@ public class PhotoPrintTests
     public void PrintJob_DownloadsThePhotoAndPrintsIt()
     {
         string dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName;
-        var photo = new System.Drawing.Bitmap(60, 40);
-        var stream = new MemoryStream();
-        photo.Save(stream, System.Drawing.Imaging.ImageFormat.Jpeg);
-        var listener = new HttpListener();
-        listener.Prefixes.Add("http://127.0.0.1:18765/");
-        listener.Start();
-        new Thread(() =>
-        {
-            var context = listener.GetContext();
-            context.Response.OutputStream.Write(stream.ToArray(), 0, (int)stream.Length);
-            context.Response.Close();
-        }).Start();
+        var listener = ServePhoto(18765);
         string paper = Run(dir, "papers", "{\"printer_name\":\"PDF\"}").lines[0];
         var a4 = JArray.Parse(paper).Single(p => (string)p["paper_name"] == "A4").ToString(Formatting.None);
         int jobsBefore = CompletedJobs();
@@ -95,18 +102,7 @@ public class PhotoPrintTests
     public void PrintJob_ReportsFailedWhenTheDownloadOrThePrinterFails(string file, string printerName)
     {
         string dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName;
-        var stream = new MemoryStream();
-        new System.Drawing.Bitmap(60, 40).Save(stream, System.Drawing.Imaging.ImageFormat.Jpeg);
-        var listener = new HttpListener();
-        listener.Prefixes.Add("http://127.0.0.1:18766/");
-        listener.Start();
-        new Thread(() =>
-        {
-            var context = listener.GetContext();
-            if (context.Request.Url.AbsolutePath == "/photo.jpg") context.Response.OutputStream.Write(stream.ToArray(), 0, (int)stream.Length);
-            else context.Response.StatusCode = 404;
-            context.Response.Close();
-        }).Start();
+        var listener = ServePhoto(18766);
         string paper = "{\"paper_name\":\"A4\",\"paper_width\":826,\"paper_height\":1169}";
 
         var (code, lines) = Run(dir, "{\"id\":\"43\",\"link\":\"http://127.0.0.1:18766/" + file + "\",\"qty\":1}", "{\"printer_name\":\"" + printerName + "\"}", paper);
