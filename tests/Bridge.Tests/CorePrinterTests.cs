@@ -234,7 +234,7 @@ namespace Bridge.Tests
 
             Assert.Equal(200, Code(reply));
             string[] after = before;
-            for (int i = 0; i < 60 && after.Length == before.Length; i++)
+            for (int i = 0; i < 60 && !after.Except(before).Any(); i++)
             {
                 Thread.Sleep(500);
                 after = Core.CompletedJobs("WPT980");

@@ -84,7 +84,7 @@ public class PhotoPrintTests
         var listener = ServePhoto(18765);
         string paper = Run(dir, "papers", "{\"printer_name\":\"PDF\"}").lines[0];
         var a4 = JArray.Parse(paper).Single(p => (string)p["paper_name"] == "A4").ToString(Formatting.None);
-        int jobsBefore = CompletedJobs();
+        string[] jobsBefore = CompletedJobs();
 
         var (code, lines) = Run(dir, "{\"_id\":\"x1\",\"id\":\"42\",\"link\":\"http://127.0.0.1:18765/photo.jpg\",\"filename\":\"photo.jpg\",\"qty\":1}", "{\"printer_name\":\"PDF\"}", a4);
         listener.Stop();
@@ -93,7 +93,7 @@ public class PhotoPrintTests
         Assert.Equal(new[] { "Printing", "Success" }, lines.Select(l => (string)JObject.Parse(l)["status"]));
         Assert.All(lines, l => Assert.Equal("42", (string)JObject.Parse(l)["id"]));
         Assert.False(File.Exists(Path.Combine(dir, "image.jpeg")));
-        Assert.True(SpinWait.SpinUntil(() => CompletedJobs() > jobsBefore, 20000));
+        Assert.True(SpinWait.SpinUntil(() => CompletedJobs().Except(jobsBefore).Any(), 20000));
     }
 
     [Theory]
@@ -113,12 +113,13 @@ public class PhotoPrintTests
         Assert.False(File.Exists(Path.Combine(dir, "image.jpeg")));
     }
 
-    static int CompletedJobs()
+    // The ids of the finished jobs CUPS still lists: it keeps a bounded history, so a new job may push an old one out.
+    static string[] CompletedJobs()
     {
         var info = new ProcessStartInfo("lpstat", "-W completed -o PDF") { UseShellExecute = false, RedirectStandardOutput = true };
         using (var p = Process.Start(info))
         {
-            return p.StandardOutput.ReadToEnd().Split(new[] { '\n' }, StringSplitOptions.RemoveEmptyEntries).Length;
+            return p.StandardOutput.ReadToEnd().Split(new[] { '\n' }, StringSplitOptions.RemoveEmptyEntries).Select(l => l.Split(' ')[0]).ToArray();
         }
     }
 }
