@@ -121,7 +121,6 @@ public class Program
         }
 
         PrintDocument printDocument = new PrintDocument();
-        PrinterSettings settings = new PrinterSettings();
 
         // Builds a new PaperSize from the caller's values, so passing back an entry from
         // ListPapers reproduces that size.
