@@ -82,10 +82,10 @@ public class Program
         Console.WriteLine(jsonvalue);
     }
 
-    public static void ListPapers(string PrinterId)
+    public static void ListPapers(string printerJson)
     {
-        // PrinterId is a PrinterJSON object serialized as JSON, not a bare printer name.
-        PrinterJSON printerObject = JsonConvert.DeserializeObject<PrinterJSON>(PrinterId)!;
+        // printerJson is a PrinterJSON object serialized as JSON, not a bare printer name.
+        PrinterJSON printerObject = JsonConvert.DeserializeObject<PrinterJSON>(printerJson)!;
         PrintDocument printDocument = new PrintDocument();
         printDocument.PrinterSettings.PrinterName = printerObject.printer_name;
 
