@@ -133,18 +133,18 @@ public class Program
             // Both flags are true when width exceeds height. For example, a 3000x2000 photo on a
             // 400x600 page sets the image flag true and the paper flag false, so the image is
             // turned to 2000x3000 before drawing.
-            bool IsPortraitimage = image.Width > image.Height;
-            bool IsPortraitPaper = e.PageBounds.Width > e.PageBounds.Height;
+            bool IsLandscapeImage = image.Width > image.Height;
+            bool IsLandscapePaper = e.PageBounds.Width > e.PageBounds.Height;
             int PrintWidth = e.PageBounds.Width;
             int PrintHeight = e.PageBounds.Height;
 
-            if (IsPortraitPaper)
+            if (IsLandscapePaper)
             {
                 e.PageSettings.Landscape = true;
             }
 
             // rotate the image when its orientation differs from the paper
-            if ((IsPortraitimage && !IsPortraitPaper) || (!IsPortraitimage && IsPortraitPaper))
+            if ((IsLandscapeImage && !IsLandscapePaper) || (!IsLandscapeImage && IsLandscapePaper))
             {
                 image.RotateFlip(System.Drawing.RotateFlipType.Rotate90FlipNone);
             }
