@@ -71,7 +71,7 @@ namespace Print
         /// <returns>根据厘米和dpi转换好的像素</returns>
         public static int getSizeByDpi(double size, int dpi)
         {
-            return (int)Math.Floor((double)size / 2.54 * dpi);
+            return (int)Math.Floor(size / 2.54 * dpi);
         }
 
         public bool CheckStringChineseReg(string text)
