@@ -36,9 +36,9 @@ namespace Print
         private ESCPrinter() { }
 
         //初始化打印机
-        private static readonly byte[] INIT = { 0x1B, 0x40 };
+        internal static readonly byte[] INIT = { 0x1B, 0x40 };
         //走纸4行并切纸
-        private static readonly byte[] FEED_CUT = { 0x1B, 0x64, 0x04, 0x1D, 0x56, 0x42, 0x00 };
+        internal static readonly byte[] FEED_CUT = { 0x1B, 0x64, 0x04, 0x1D, 0x56, 0x42, 0x00 };
         //钱箱脉冲
         private static readonly byte[] OPEN_CASHBOX = { 0x1B, 0x70, 0x00, 0x19, 0xFA };
 

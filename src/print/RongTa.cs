@@ -84,10 +84,10 @@ namespace print
             string path = img.getPrintImageForFENTAREL(pageWidth, message, false, 7, 0.0, 30, FontStyle.Bold);
 
             List<byte> data = new List<byte>();
-            data.AddRange(new byte[] { 0x1B, 0x40 });
+            data.AddRange(ESCPrinter.INIT);
             data.AddRange(ESCPrinter.Raster(path));
             // 走纸并切纸
-            data.AddRange(new byte[] { 0x1B, 0x64, 0x04, 0x1D, 0x56, 0x42, 0x00 });
+            data.AddRange(ESCPrinter.FEED_CUT);
 
             send(portName, printerName, data.ToArray(), key, isUnique);
         }
@@ -108,7 +108,7 @@ namespace print
 
                 Encoding gb = Encoding.GetEncoding("GB2312");
                 List<byte> data = new List<byte>();
-                data.AddRange(new byte[] { 0x1B, 0x40 });
+                data.AddRange(ESCPrinter.INIT);
                 foreach (string line in message.Split('@'))
                 {
                     string[] strPubValue = line.Split('^');
