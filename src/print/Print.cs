@@ -2667,40 +2667,40 @@ namespace print {
                 if (jsonMessage != null)
                 {
                     //金额
-                    BrariRix.CYRIBEXPayInfo obdevanPosInfo = new BrariRix.CYRIBEXPayInfo();
+                    BrariRix.CYRIBEXPayInfo cyribexPayInfo = new BrariRix.CYRIBEXPayInfo();
                     // Money goes as sent, cents included, to both thisSaleMoney and saleMoney
                     // ("12.50" stays "12.50"). A missing Money key throws into 777.
-                    obdevanPosInfo.thisSaleMoney = jsonMessage["Money"].ToString();
-                    obdevanPosInfo.saleMoney = jsonMessage["Money"].ToString();
+                    cyribexPayInfo.thisSaleMoney = jsonMessage["Money"].ToString();
+                    cyribexPayInfo.saleMoney = jsonMessage["Money"].ToString();
 
                     //商户代码
                     if (jsonMessage.ContainsKey("storeCode"))
                     {
                         // storeCode fills storeCode, VoucherCode fills billNumber, and isBack is
                         // copied as text. All three are optional.
-                        obdevanPosInfo.storeCode = jsonMessage["storeCode"].ToString();
+                        cyribexPayInfo.storeCode = jsonMessage["storeCode"].ToString();
                     }
                     //单据号
                     if (jsonMessage.ContainsKey("VoucherCode"))
                     {
-                        obdevanPosInfo.billNumber = jsonMessage["VoucherCode"].ToString();
+                        cyribexPayInfo.billNumber = jsonMessage["VoucherCode"].ToString();
                     }
                     //退货标志
                     if (jsonMessage.ContainsKey("isBack"))
                     {
-                        obdevanPosInfo.isBack = jsonMessage["isBack"].ToString();
+                        cyribexPayInfo.isBack = jsonMessage["isBack"].ToString();
                     }
                     // payAndRetund is reached through CYRIBEXPay.Instance and receives the info object
                     // by ref. Its lower-case message field feeds the 888 reply.
-                    if (BrariRix.CYRIBEXPay.Instance.payAndRetund(ref obdevanPosInfo))
+                    if (BrariRix.CYRIBEXPay.Instance.payAndRetund(ref cyribexPayInfo))
                     {
 
-                        result = "{\"code\":200,\"data\":" + JsonConvert.SerializeObject(obdevanPosInfo) + "}";
+                        result = "{\"code\":200,\"data\":" + JsonConvert.SerializeObject(cyribexPayInfo) + "}";
                     }
                     else
                     {
                         // A null message throws on ToString and turns the reply into 777.
-                        string msg = obdevanPosInfo.message.ToString();
+                        string msg = cyribexPayInfo.message.ToString();
                         msg.Replace(" ", "");
                         result = JsonConvert.SerializeObject(new { code = 888, message = msg });
                     }
