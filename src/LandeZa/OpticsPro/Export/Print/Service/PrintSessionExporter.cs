@@ -267,7 +267,7 @@ namespace LandeZa.OpticsPro.Export.Print.Service
 			}
 		}
 
-		private void OnPrintCanceled(object sender, WritingCancelledEventArgs writingCompletedEventArgs)
+		private void OnPrintCanceled(object sender, WritingCancelledEventArgs writingCancelledEventArgs)
 		{
 			Cancel();
 		}
