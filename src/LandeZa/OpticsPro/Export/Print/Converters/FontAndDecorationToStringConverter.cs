@@ -17,13 +17,13 @@ namespace LandeZa.OpticsPro.Export.Print.Converters
             // Returns an empty string when the family is missing or of another type.
             if (values.Length == 2 && values[0] != null)
             {
-                var fonyFamily = values[0] as FontFamily;
-                if (fonyFamily != null)
+                var fontFamily = values[0] as FontFamily;
+                if (fontFamily != null)
                 {
                     var fontSize = (double) values[1];
 
                     // The size is rounded to whole points, for example "Arial, 12pt".
-                    return String.Format("{0}, {1:0}{2}", fonyFamily.Source,
+                    return String.Format("{0}, {1:0}{2}", fontFamily.Source,
                         UnitConverter.ConvertFromDiu(fontSize, ViewModels.MeasurementUnit.Points),
                         Resources.Pt);
                 }
