@@ -267,10 +267,10 @@ namespace LandeZa.OpticsPro.Export.Print.ViewModels
                     devModeHandle.Free();
                 }
 
-                var convertDevModeToPrintTicket = printTicketConverter.ConvertDevModeToPrintTicket(devMode);
+                var devModePrintTicket = printTicketConverter.ConvertDevModeToPrintTicket(devMode);
                 // The edited settings are validated against the printer's capabilities, so values
                 // the driver cannot support are adjusted.
-                var validationResult = this.SelectedPrinter.MergeAndValidatePrintTicket(this.model.PrintTicket, convertDevModeToPrintTicket);
+                var validationResult = this.SelectedPrinter.MergeAndValidatePrintTicket(this.model.PrintTicket, devModePrintTicket);
                 var printTicket = validationResult.ValidatedPrintTicket;
                 var newPageSize = printTicket.PageMediaSize;
                 // Sizes are matched by name and dimensions rather than by reference, because the
