@@ -290,10 +290,10 @@ namespace LandeZa.OpticsPro.Export.Print.ViewModels
 
                 if (printTicket.PageOrientation.HasValue)
                 {
-                    var porientation = (PageOrientation)printTicket.PageOrientation.Value;
-                    if (this.SelectedPageOrientation != porientation)
+                    var pageOrientation = (PageOrientation)printTicket.PageOrientation.Value;
+                    if (this.SelectedPageOrientation != pageOrientation)
                     {
-                        this.SelectedPageOrientation = this.PageOrientations.FirstOrDefault(o => o == porientation);
+                        this.SelectedPageOrientation = this.PageOrientations.FirstOrDefault(o => o == pageOrientation);
                     }
                 }
 
