@@ -61,12 +61,12 @@ namespace LandeZa.OpticsPro.Export.Print.BitmapProviders
         {
             // Converts device-independent units to inches and then to pixels; for example 480 DIU
             // is 5 inches, which gives 1500 pixels at 300 dpi.
-            var outputWidthInch = UnitConverter.ConvertFromDiu(widthDiu, MeasurementUnit.Inches) * resolutionDpi;
-            var outputHeightInch = UnitConverter.ConvertFromDiu(heightDiu, MeasurementUnit.Inches) * resolutionDpi;
+            var outputWidthPixels = UnitConverter.ConvertFromDiu(widthDiu, MeasurementUnit.Inches) * resolutionDpi;
+            var outputHeightPixels = UnitConverter.ConvertFromDiu(heightDiu, MeasurementUnit.Inches) * resolutionDpi;
 
             // The longer side sets OutputWidth, so the image is sized by its longest edge whatever
             // its orientation; fractional pixels round up.
-            var outputWidth = (int)Math.Ceiling(Math.Max(outputWidthInch, outputHeightInch));
+            var outputWidth = (int)Math.Ceiling(Math.Max(outputWidthPixels, outputHeightPixels));
 
             var outputSettings = CreateOutputSettings();
             outputSettings.OutputWidth = outputWidth;
