@@ -140,14 +140,14 @@ namespace LandeZa.OpticsPro.Export.Print.Service
         {
             get
             {
-                var iDopMetadata = this.Metadata;
-                if (iDopMetadata == null || !iDopMetadata.Rotation.HasValue)
+                var metadata = this.Metadata;
+                if (metadata == null || !metadata.Rotation.HasValue)
                 {
                     // Missing metadata or missing EXIF orientation means no rotation is applied.
                     return ImageRotation.None;
                 }
 
-                return ExifHelper.GetRotationFromExif((int)iDopMetadata.Rotation);
+                return ExifHelper.GetRotationFromExif((int)metadata.Rotation);
             }
         }
 
@@ -158,8 +158,8 @@ namespace LandeZa.OpticsPro.Export.Print.Service
         {
             get
             {
-                var iDopMetadata = this.Metadata;
-                return iDopMetadata == null ? (DateTime?)null : iDopMetadata.ShotDate;
+                var metadata = this.Metadata;
+                return metadata == null ? (DateTime?)null : metadata.ShotDate;
             }
         }
 
@@ -170,8 +170,8 @@ namespace LandeZa.OpticsPro.Export.Print.Service
         {
             get
             {
-                var iDopMetadata = this.Metadata;
-                return iDopMetadata == null ? (int?)null : iDopMetadata.ISO;
+                var metadata = this.Metadata;
+                return metadata == null ? (int?)null : metadata.ISO;
             }
         }
 
@@ -182,8 +182,8 @@ namespace LandeZa.OpticsPro.Export.Print.Service
         {
             get
             {
-                var iDopMetadata = this.Metadata;
-                return iDopMetadata == null ? (double?)null : iDopMetadata.FocalLength;
+                var metadata = this.Metadata;
+                return metadata == null ? (double?)null : metadata.FocalLength;
             }
         }
 
@@ -194,8 +194,8 @@ namespace LandeZa.OpticsPro.Export.Print.Service
         {
             get
             {
-                var iDopMetadata = this.Metadata;
-                return iDopMetadata == null ? (double?)null : iDopMetadata.Aperture;
+                var metadata = this.Metadata;
+                return metadata == null ? (double?)null : metadata.Aperture;
             }
         }
 
@@ -206,8 +206,8 @@ namespace LandeZa.OpticsPro.Export.Print.Service
         {
             get
             {
-                var iDopMetadata = this.Metadata;
-                return iDopMetadata == null ? (double?)null : iDopMetadata.ExposureTime;
+                var metadata = this.Metadata;
+                return metadata == null ? (double?)null : metadata.ExposureTime;
             }
         }
 
