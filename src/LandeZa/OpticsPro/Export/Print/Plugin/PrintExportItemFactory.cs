@@ -20,8 +20,7 @@ namespace LandeZa.OpticsPro.Export.Print.Plugin
         public IExportItem Create([NotNull] IDopItem dopItem, [NotNull] IExportStatusController exportStatusController,
 			[NotNull] ICorrectionSettingsService correctionSettingsService, [NotNull] IProcessingServiceStatistics processingServiceStatistics)
 		{
-            IExportItem item = new PrintItem(dopItem, exportStatusController, correctionSettingsService, processingServiceStatistics);
-            return item;
+            return new PrintItem(dopItem, exportStatusController, correctionSettingsService, processingServiceStatistics);
         }
 
         #endregion

@@ -128,8 +128,7 @@ namespace LandeZa.OpticsPro.Export.Print.Service
 
         public IPrintSessionExporter CreatePrintSessionExporter(IPrintSession printSession)
         {
-            IPrintSessionExporter printSessionExporter = printSessionExporterFactory.CreatePrintSessionExporter(printSession);
-            return printSessionExporter;
+            return printSessionExporterFactory.CreatePrintSessionExporter(printSession);
         }
 
         #endregion
