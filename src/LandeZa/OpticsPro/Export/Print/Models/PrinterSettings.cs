@@ -231,7 +231,7 @@ namespace LandeZa.OpticsPro.Export.Print.Models
             catch (Exception e)
             {
                 // A machine without a default printer throws here; the first printer is used.
-                PrintLogExtension.Print(Log.Helper).Warn(e, "Could not read the default printer");
+                Log.Helper.Print().Warn(e, "Could not read the default printer");
             }
 
             ApplyPrinter(defaultPrinter ?? printers.FirstOrDefault());
@@ -317,7 +317,7 @@ namespace LandeZa.OpticsPro.Export.Print.Models
             catch (Exception e)
             {
                 // Without a print spooler there is no printer to offer.
-                PrintLogExtension.Print(Log.Helper).Warn(e, "Could not list the printers");
+                Log.Helper.Print().Warn(e, "Could not list the printers");
             }
         }
 
@@ -344,7 +344,7 @@ namespace LandeZa.OpticsPro.Export.Print.Models
                 }
                 catch (Exception e)
                 {
-                    PrintLogExtension.Print(Log.Helper).Warn(e, "Could not read the capabilities of printer {0}", printer.FullName);
+                    Log.Helper.Print().Warn(e, "Could not read the capabilities of printer {0}", printer.FullName);
                     printTicket = printTicket ?? new PrintTicket();
                 }
             }
@@ -488,7 +488,7 @@ namespace LandeZa.OpticsPro.Export.Print.Models
                 }
                 catch (Exception e)
                 {
-                    PrintLogExtension.Print(Log.Helper).Warn(e, "Could not read the imageable area of printer {0}", selectedPrinter.FullName);
+                    Log.Helper.Print().Warn(e, "Could not read the imageable area of printer {0}", selectedPrinter.FullName);
                 }
             }
 

@@ -39,11 +39,11 @@ namespace LandeZa.OpticsPro.Export.Print.Plugin
 
 		public FrameworkElement Create(IExportSession exportSession)
 		{
-			PrintLogExtension.Print(Log.Helper).Trace("Create PrintControlViewModel");
+			Log.Helper.Print().Trace("Create PrintControlViewModel");
 			// The session must be a PrintSession from PrintExportSessionFactory; any other type
 			// throws InvalidCastException.
 			var viewModel = new PrintControlViewModel((IPrintSession) exportSession, opticsProFeature);
-			PrintLogExtension.Print(Log.Helper).Trace("Create print control");
+			Log.Helper.Print().Trace("Create print control");
 			var control = new PrintControl
 			{
 				DataContext = viewModel

@@ -70,7 +70,7 @@ namespace LandeZa.OpticsPro.Export.Print.Service
             {
                 // Creation failure is only logged; the session still exists and later file writes
                 // into the folder can fail.
-                PrintLogExtension.Print(Log.Helper).Error(e, "Could not create the folder for printed images");
+                Log.Helper.Print().Error(e, "Could not create the folder for printed images");
             }
         }
 

@@ -106,14 +106,14 @@ namespace LandeZa.OpticsPro.Export.Print.Service
 		{
 			if (documentWriter != null)
 			{
-				PrintLogExtension.Print(Log.Helper).Trace("Print session is canceled");
+				Log.Helper.Print().Trace("Print session is canceled");
 				progression.Status = ProgressionStatus.Cancelling;
 				// Queued asynchronously so a cancel raised from a dispatcher callback does not
 				// re-enter the writer synchronously.
 				Dispatch(true, documentWriter.CancelAsync);
 			}
 			else
-				PrintLogExtension.Print(Log.Helper).Trace("Print session is canceled but documentWriter=null");
+				Log.Helper.Print().Trace("Print session is canceled but documentWriter=null");
 		}
 
 		private void CancelProcessing()
@@ -154,12 +154,12 @@ namespace LandeZa.OpticsPro.Export.Print.Service
 		{
 			if (isCancelled)
 			{
-				PrintLogExtension.Print(Log.Helper).Trace("Print item: {0} has been canceled", processingItem.ProcessingSource.Name);
+				Log.Helper.Print().Trace("Print item: {0} has been canceled", processingItem.ProcessingSource.Name);
 				return;
 			}
 			if (processingItem.Status == ProcessingItemStatus.Processed)
 			{
-				PrintLogExtension.Print(Log.Helper).Trace("Print item: {0} is processed correctly", processingItem.ProcessingSource.Name);
+				Log.Helper.Print().Trace("Print item: {0} is processed correctly", processingItem.ProcessingSource.Name);
 				progression.IncrementProcessed();
 			}
 			else if (processingItem.Status == ProcessingItemStatus.Error)
@@ -169,7 +169,7 @@ namespace LandeZa.OpticsPro.Export.Print.Service
 				Exception mostSevereError = null;
 				if (processingItem.Errors.Any())
 					mostSevereError = processingItem.Errors.First();
-				PrintLogExtension.Print(Log.Helper)
+				Log.Helper.Print()
 					.Trace("Print item: {0} is not processed correctly {1}", processingItem.ProcessingSource.Name,
 						mostSevereError != null ? mostSevereError.Message : string.Empty);
 				progression.SetError(ErrorType.ProcessingError, mostSevereError);
@@ -178,7 +178,7 @@ namespace LandeZa.OpticsPro.Export.Print.Service
 				Cancel();
 			}
 			else
-				PrintLogExtension.Print(Log.Helper).Trace("Print item: {0} status is unknown");
+				Log.Helper.Print().Trace("Print item: {0} status is unknown");
 		}
 
 		private void PrintDocument()
@@ -189,20 +189,20 @@ namespace LandeZa.OpticsPro.Export.Print.Service
 			if (printSession.Items.Any(x => string.IsNullOrEmpty(x.SourcePath)))
 			{
 				progression.SetError(ErrorType.ProcessingError, new Exception("Could not find one or more images."));
-				PrintLogExtension.Print(Log.Helper).Trace("Print error: not found one or more images");
+				Log.Helper.Print().Trace("Print error: not found one or more images");
 				Cancel();
 				return;
 			}
 
 			PrintQueue printerQueue = printSession.Settings.PrinterSettings.SelectedPrinter;
-			PrintLogExtension.Print(Log.Helper).Trace("Print queue is: {0}", printerQueue.Name);
+			Log.Helper.Print().Trace("Print queue is: {0}", printerQueue.Name);
 			documentWriter = documentWriterFactory.CreateDocumentWriter(printerQueue);
-			PrintLogExtension.Print(Log.Helper).Trace("Print document writer created");
+			Log.Helper.Print().Trace("Print document writer created");
 			// Handlers are attached before WriteAsync so no early progress or completion event is
 			// missed.
 			SubscribeWriterEvents();
 			documentWriter.WriteAsync(paginator, printSession.Settings.PrinterSettings.PrintTicket);
-			PrintLogExtension.Print(Log.Helper).Trace("Print WriteAsync started");
+			Log.Helper.Print().Trace("Print WriteAsync started");
 		}
 
 		private void SubscribeWriterEvents()
@@ -221,17 +221,17 @@ namespace LandeZa.OpticsPro.Export.Print.Service
 
 		private void OnPrintCompleted(object sender, WritingCompletedEventArgs writingCompletedEventArgs)
 		{
-			PrintLogExtension.Print(Log.Helper).Trace("Print completed");
+			Log.Helper.Print().Trace("Print completed");
 			// Detached first so a Cancel issued below cannot call back into this handler.
 			UnsubscribeWriterEvents();
 			if (writingCompletedEventArgs.Cancelled || isCancelled)
 			{
-				PrintLogExtension.Print(Log.Helper).Trace("Print canceled");
+				Log.Helper.Print().Trace("Print canceled");
 				// Cancelled by the writer rather than by the user, so processing is stopped and
 				// recorded as a cancellation error.
 				if (!isCancelled)
 				{
-					PrintLogExtension.Print(Log.Helper).Trace("Print canceled with error");
+					Log.Helper.Print().Trace("Print canceled with error");
 					paginator.CancelDocument();
 					progression.SetError(ErrorType.PrintingCancelled, null);
 				}
@@ -242,14 +242,14 @@ namespace LandeZa.OpticsPro.Export.Print.Service
 				// Print call.
 				if (progression.Status != ProgressionStatus.Error)
 				{
-					PrintLogExtension.Print(Log.Helper).Trace("Print has no error");
+					Log.Helper.Print().Trace("Print has no error");
 					progression.Current = progression.Maximum;
 					progression.Status = ProgressionStatus.Completed;
 				}
 			}
 			else if (writingCompletedEventArgs.Error != null)
 			{
-				PrintLogExtension.Print(Log.Helper).Trace("Print encountered an exception {0}", writingCompletedEventArgs.Error.Message);
+				Log.Helper.Print().Trace("Print encountered an exception {0}", writingCompletedEventArgs.Error.Message);
 				progression.SetError(ErrorType.PrintingError, writingCompletedEventArgs.Error);
 				// When this session did not request the cancel, the session and spooled job are
 				// torn down here.
@@ -261,7 +261,7 @@ namespace LandeZa.OpticsPro.Export.Print.Service
 			}
 			else
 			{
-				PrintLogExtension.Print(Log.Helper).Trace("Print completed correctly");
+				Log.Helper.Print().Trace("Print completed correctly");
 				progression.Current = progression.Maximum;
 				progression.Status = ProgressionStatus.Completed;
 			}
@@ -283,7 +283,7 @@ namespace LandeZa.OpticsPro.Export.Print.Service
 		{
 			try
 			{
-				PrintLogExtension.Print(Log.Helper).Trace("Print job has been canceled: {0}", jobName);
+				Log.Helper.Print().Trace("Print job has been canceled: {0}", jobName);
 				PrintSystemJobInfo info =
 					printSession.Settings.PrinterSettings.SelectedPrinter.GetPrintJobInfoCollection().FirstOrDefault(j => j.Name == jobName);
 				if (info != null)
@@ -291,7 +291,7 @@ namespace LandeZa.OpticsPro.Export.Print.Service
 			}
 			catch (PrintJobException e)
 			{
-				PrintLogExtension.Print(Log.Helper).Warn(e, "Could not cancel job: {0}", jobName);
+				Log.Helper.Print().Warn(e, "Could not cancel job: {0}", jobName);
 			}
 		}
 

@@ -41,7 +41,7 @@ namespace LandeZa.OpticsPro.Export.Print.Service
             {
                 // When cancellation fails, subscribers still get a completion event flagged as
                 // cancelled with the exception attached.
-                PrintLogExtension.Print(Log.Helper).Warn("Could not cancel write", e);
+                Log.Helper.Print().Warn("Could not cancel write", e);
                 this.RaiseWritingCompleted(this, new WritingCompletedEventArgs(true, null, e));
             }
         }
@@ -80,7 +80,7 @@ namespace LandeZa.OpticsPro.Export.Print.Service
             {
                 // Any failure is reported through WritingCompleted with cancelled set to false,
                 // never thrown to the caller.
-                PrintLogExtension.Print(Log.Helper).Warn("Could write async", e);
+                Log.Helper.Print().Warn("Could write async", e);
                 this.RaiseWritingCompleted(this, new WritingCompletedEventArgs(false, null, e));
             }
         }

@@ -124,7 +124,7 @@ namespace LandeZa.OpticsPro.Export.Print.ViewModels
 
       if (message != null)
       {
-        PrintLogExtension.Print(Log.Helper).Trace("No printer detected");
+        Log.Helper.Print().Trace("No printer detected");
         message.Button = MessageBoxButton.OK;
         message.Icon = MessageBoxImage.Hand;
         this.ShowMessage(message);
@@ -146,7 +146,7 @@ namespace LandeZa.OpticsPro.Export.Print.ViewModels
 
       if (message != null)
       {
-        PrintLogExtension.Print(Log.Helper).Trace("No compatible printer %s", message);
+        Log.Helper.Print().Trace("No compatible printer %s", message);
         message.Button = MessageBoxButton.OK;
         message.Icon = MessageBoxImage.Hand;
         this.ShowMessage(message);
@@ -159,11 +159,11 @@ namespace LandeZa.OpticsPro.Export.Print.ViewModels
     {
       if (this.EnsureCanPrint())
       {
-        PrintLogExtension.Print(Log.Helper).Trace("Start printing");
+        Log.Helper.Print().Trace("Start printing");
         // Disables the view before the dialog closes with a true result.
         this.IsEnabled = false;
         this.CloseDialog(true);
-        PrintLogExtension.Print(Log.Helper).Trace("End printing");
+        Log.Helper.Print().Trace("End printing");
       }
     }
 
