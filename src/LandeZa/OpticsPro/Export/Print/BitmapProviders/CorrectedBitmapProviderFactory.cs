@@ -26,7 +26,7 @@ namespace LandeZa.OpticsPro.Export.Print.BitmapProviders
         public IPrintBitmapProvider CreateBitmapProvider(IPrintItem printItem)
         {
             // The processing service is resolved for each provider, at creation time.
-            var processingService = ServiceLocatorHelperExtension.ServiceLocator(Services.Helper).GetModule<IProcessingService>();
+            var processingService = Services.Helper.ServiceLocator().GetModule<IProcessingService>();
             return new CorrectedBitmapProvider(printItem, processingService, sessionPrintFolder);
         }
 

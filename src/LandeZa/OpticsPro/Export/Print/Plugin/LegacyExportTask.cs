@@ -20,8 +20,8 @@ namespace LandeZa.OpticsPro.Export.Print.Plugin
 		/// </summary>
 		public LegacyExportTask(IExportSession exportSession)
 		{
-			IDopProductDescription dopProductDescription = ServiceLocatorHelperExtension.ServiceLocator(Services.Helper).GetModule<IDopProductDescription>();
-			IDopSelectionManager dopSelectionService = ServiceLocatorHelperExtension.ServiceLocator(Services.Helper).GetService<IDopSelectionManager>();
+			IDopProductDescription dopProductDescription = Services.Helper.ServiceLocator().GetModule<IDopProductDescription>();
+			IDopSelectionManager dopSelectionService = Services.Helper.ServiceLocator().GetService<IDopSelectionManager>();
 			sessionExporter = new PrintSessionExporter((IPrintSession) exportSession, dopProductDescription, dopSelectionService,
 			   PrinterDocumentWriterFactory.Instance, DispatcherHelper.Instance);
 			this.progression = sessionExporter.Progression;

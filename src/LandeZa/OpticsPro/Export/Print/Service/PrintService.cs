@@ -106,7 +106,7 @@ namespace LandeZa.OpticsPro.Export.Print.Service
         {
             // Each item is wrapped as the export item factory does, with the host's correction and
             // statistics services; this command has no export status controller.
-            var serviceLocator = ServiceLocatorHelperExtension.ServiceLocator(Services.Helper);
+            var serviceLocator = Services.Helper.ServiceLocator();
             return new PrintSession(items.Select(item => (IPrintItem)new PrintItem(item, null, serviceLocator.GetService<ICorrectionSettingsService>(),
                 serviceLocator.GetModule<IProcessingServiceStatistics>())), TemporaryPrintFilesFolder);
         }
