@@ -21,8 +21,8 @@ namespace LandeZa.OpticsPro.Export.Print.Plugin
 		public LegacyExportTask(IExportSession exportSession)
 		{
 			IDopProductDescription dopProductDescription = Services.Helper.ServiceLocator().GetModule<IDopProductDescription>();
-			IDopSelectionManager dopSelectionService = Services.Helper.ServiceLocator().GetService<IDopSelectionManager>();
-			sessionExporter = new PrintSessionExporter((IPrintSession) exportSession, dopProductDescription, dopSelectionService,
+			IDopSelectionManager dopSelectionManager = Services.Helper.ServiceLocator().GetService<IDopSelectionManager>();
+			sessionExporter = new PrintSessionExporter((IPrintSession) exportSession, dopProductDescription, dopSelectionManager,
 			   PrinterDocumentWriterFactory.Instance, DispatcherHelper.Instance);
 			this.progression = sessionExporter.Progression;
 		}
