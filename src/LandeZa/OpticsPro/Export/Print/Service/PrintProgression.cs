@@ -152,14 +152,14 @@ namespace LandeZa.OpticsPro.Export.Print.Service
             Increment(progress);
         }
 
-        public void SetProcessingStep(double u)
+        public void SetProcessingStep(double step)
         {
-            ProcessingStep = u;
+            ProcessingStep = step;
         }
 
-        public void SetPrintPageStep(double u)
+        public void SetPrintPageStep(double step)
         {
-            PrintPageStep = u;
+            PrintPageStep = step;
         }
 
         public void IncrementProcessed()
