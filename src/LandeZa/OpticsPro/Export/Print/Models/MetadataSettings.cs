@@ -270,12 +270,11 @@ namespace LandeZa.OpticsPro.Export.Print.Models
 
         private void RaiseEvent(Action action)
         {
-            // Copying the delegate first means a handler removed on another thread between the
-            // check and the call cannot cause a null call.
-            Action raiser = action;
-            if (raiser != null)
+            // The event's delegate was copied when it was passed in, so a handler removed on
+            // another thread between the check and the call cannot cause a null call.
+            if (action != null)
             {
-                raiser();
+                action();
             }
         }
     }
