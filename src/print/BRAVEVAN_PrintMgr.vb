@@ -318,17 +318,17 @@ Namespace Print
                     Case esriGeometryType.esriGeometryPoint
                         While Not pFeature Is Nothing
                             If bFirst Then
-                                Shield = pFeature.Fields.FindFieldByAliasName(BRAVEVAN_ComnLib.String_GBKToUnicode(StrField).ToString)
+                                Shield = pFeature.Fields.FindFieldByAliasName(BRAVEVAN_ComnLib.String_GBKToUnicode(StrField))
                                 ' If the label field is not found by alias, the method exits and
                                 ' nothing is labeled. The size and angle fields are optional, and
                                 ' -1 selects the defaults below.
                                 If Shield = -1 Then Exit Sub
-                                SSize = pFeature.Fields.FindFieldByAliasName(BRAVEVAN_ComnLib.String_GBKToUnicode(SizeField).ToString)
-                                Angle = pFeature.Fields.FindFieldByAliasName(BRAVEVAN_ComnLib.String_GBKToUnicode(AngleField).ToString)
+                                SSize = pFeature.Fields.FindFieldByAliasName(BRAVEVAN_ComnLib.String_GBKToUnicode(SizeField))
+                                Angle = pFeature.Fields.FindFieldByAliasName(BRAVEVAN_ComnLib.String_GBKToUnicode(AngleField))
                             End If
                             ' Features with a null label value are passed over.
                             If pFeature.Value(Shield) Is System.DBNull.Value = False Then
-                                pTextSymbol.Text = BRAVEVAN_ComnLib.String_UnicodeToGBK(pFeature.Value(Shield).ToString).ToString
+                                pTextSymbol.Text = BRAVEVAN_ComnLib.String_UnicodeToGBK(pFeature.Value(Shield).ToString)
                                 If Angle <> -1 Then
                                     pTextSymbol.Angle = Convert.ToDouble(pFeature.Value(Angle))
                                 Else
@@ -599,7 +599,7 @@ Namespace Print
                 ' references to its map stay valid while its layers are replaced.
                 CopyAndOverwriteMap(m_Map.Map, pFrame.Map)                                  '复制地图
                 Me.m_PrintMapActiveView = CType(pFrame.Map, IActiveView)
-                Me.m_PrintMapContent = CType(pFrame.Map, IMap)
+                Me.m_PrintMapContent = pFrame.Map
                 ' The reference scale is the current scale of the main map. Together with
                 ' ScaleSymbols below, symbol and text sizes on paper match what was shown on
                 ' screen at that scale.
@@ -625,7 +625,7 @@ Namespace Print
                     pFetLyr.ScaleSymbols = True
                 Next
 
-                CType(CType(m_PrintMap.PageLayout, IGraphicsContainer), IGraphicsContainer).UpdateElement(pFrame)
+                CType(m_PrintMap.PageLayout, IGraphicsContainer).UpdateElement(pFrame)
                 m_PrintMap.Refresh()
             Catch ex As Exception
                 MessageBox.Show("位于函数：PrintByReplace" & ControlChars.CrLf & ex.Message, "打印", MessageBoxButtons.OK, MessageBoxIcon.Information)
