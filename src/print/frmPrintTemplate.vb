@@ -73,12 +73,12 @@ Public Class frmPrintTemplate
                 ' The Custom list also routes here while this tab is active; with the General set
                 ' empty nothing is selected and nothing is previewed.
                 If lstGeneral.SelectedItem Is Nothing Then Exit Sub
-                strFile = Convert.ToString(Application.StartupPath & "\Templates\General\" & lstGeneral.SelectedItem.ToString)
+                strFile = Application.StartupPath & "\Templates\General\" & lstGeneral.SelectedItem.ToString
                 ' A name whose file is gone is skipped silently, and the previous preview stays.
                 If Not IO.File.Exists(strFile) Then Exit Sub
                 OpenDocument(strFile)
             ElseIf TabControl1.SelectedIndex = 1 Then
-                strFile = Convert.ToString(Application.StartupPath & "\Templates\Custom\" & lstCustom.SelectedItem.ToString)
+                strFile = Application.StartupPath & "\Templates\Custom\" & lstCustom.SelectedItem.ToString
                 If Not IO.File.Exists(strFile) Then Exit Sub
                 OpenDocument(strFile)
             End If
