@@ -544,12 +544,12 @@ Namespace Print
                 ' instead of scaling it.
                 m_PrintMap.Page.PageToPrinterMapping = esriPageToPrinterMapping.esriPageMappingCrop
                 m_PrintMap.Printer.Paper.Orientation = m_PrintMap.Page.Orientation
-                Dim pPrinter22 As ESRI.ArcGIS.Output.IPrinter
-                pPrinter22 = m_PrintMap.Printer
+                Dim pPrinter As ESRI.ArcGIS.Output.IPrinter
+                pPrinter = m_PrintMap.Printer
                 Dim tmpFormHeight, tmpFormWidth As Double
-                pPrinter22.Paper.QueryPaperSize(tmpFormWidth, tmpFormHeight)
-                If pPrinter22.Paper.Orientation <> m_PrintMap.Page.Orientation Then
-                    pPrinter22.Paper.Orientation = m_PrintMap.Page.Orientation
+                pPrinter.Paper.QueryPaperSize(tmpFormWidth, tmpFormHeight)
+                If pPrinter.Paper.Orientation <> m_PrintMap.Page.Orientation Then
+                    pPrinter.Paper.Orientation = m_PrintMap.Page.Orientation
                 End If
                 ' Prints page 1 through page 1 with no overlap.
                 m_PrintMap.PrintPageLayout(1, 1, 0)
