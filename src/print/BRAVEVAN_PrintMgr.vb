@@ -38,7 +38,7 @@ Namespace Print
 		Private m_PrintMapContent As ESRI.ArcGIS.Carto.IMap
 		Private pGrpEle As IGroupElement
 
-		Private m_PrintType As BRAVEVAN_EnumPrintType = 0
+		Private m_PrintType As BRAVEVAN_EnumPrintType = BRAVEVAN_EnumPrintType.NoPrint
 		Private m_TemplateName As String = "default"
 #End Region
 

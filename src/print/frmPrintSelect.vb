@@ -1,7 +1,7 @@
 Namespace Print
 Public Class frmPrintSelect
 
-    Public SelectPrintType As ComnLib.BRAVEVAN_EnumPrintType = 0
+    Public SelectPrintType As ComnLib.BRAVEVAN_EnumPrintType = ComnLib.BRAVEVAN_EnumPrintType.NoPrint
     Public SelectTemplate As Boolean = False
     Public DefaultTemplate As Boolean = True
     ''' <summary>
