@@ -302,7 +302,7 @@ Namespace Print
             pTextSymbol = New TextSymbol
             Dim StrText As String = ""
             Dim ps As Double = m_Map.UpdateMapScale
-            Dim Shield As Integer = -1
+            Dim LabelIndex As Integer = -1
             Dim SSize As Integer = -1
             Dim Angle As Integer = -1
             Dim bFirst As Boolean = True
@@ -318,17 +318,17 @@ Namespace Print
                     Case esriGeometryType.esriGeometryPoint
                         While Not pFeature Is Nothing
                             If bFirst Then
-                                Shield = pFeature.Fields.FindFieldByAliasName(BRAVEVAN_ComnLib.String_GBKToUnicode(StrField))
+                                LabelIndex = pFeature.Fields.FindFieldByAliasName(BRAVEVAN_ComnLib.String_GBKToUnicode(StrField))
                                 ' If the label field is not found by alias, the method exits and
                                 ' nothing is labeled. The size and angle fields are optional, and
                                 ' -1 selects the defaults below.
-                                If Shield = -1 Then Exit Sub
+                                If LabelIndex = -1 Then Exit Sub
                                 SSize = pFeature.Fields.FindFieldByAliasName(BRAVEVAN_ComnLib.String_GBKToUnicode(SizeField))
                                 Angle = pFeature.Fields.FindFieldByAliasName(BRAVEVAN_ComnLib.String_GBKToUnicode(AngleField))
                             End If
                             ' Features with a null label value are passed over.
-                            If pFeature.Value(Shield) Is System.DBNull.Value = False Then
-                                pTextSymbol.Text = BRAVEVAN_ComnLib.String_UnicodeToGBK(pFeature.Value(Shield).ToString)
+                            If pFeature.Value(LabelIndex) Is System.DBNull.Value = False Then
+                                pTextSymbol.Text = BRAVEVAN_ComnLib.String_UnicodeToGBK(pFeature.Value(LabelIndex).ToString)
                                 If Angle <> -1 Then
                                     pTextSymbol.Angle = Convert.ToDouble(pFeature.Value(Angle))
                                 Else
