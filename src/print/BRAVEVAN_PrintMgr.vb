@@ -289,11 +289,11 @@ Namespace Print
         ''' <param name="SizeField"></param>
         ''' <param name="AngleField"></param>
         ''' <param name="DataScale"></param>
-        ''' <param name="m_pFeatureCursor"></param>
+        ''' <param name="pFeatureCursor"></param>
         ''' <remarks></remarks>
         Private Sub DrawAnnoLayer(ByVal StrField As String, _
                                 ByVal SizeField As String, ByVal AngleField As String, _
-                                ByVal DataScale As String, ByVal m_pFeatureCursor As ESRI.ArcGIS.Geodatabase.IFeatureCursor)
+                                ByVal DataScale As String, ByVal pFeatureCursor As ESRI.ArcGIS.Geodatabase.IFeatureCursor)
             Dim pFeature As IFeature = Nothing
             Dim pElement As IElement = Nothing
             Dim pTextElement As ITextElement = Nothing
@@ -309,8 +309,8 @@ Namespace Print
 
             pTextSymbol.HorizontalAlignment = esriTextHorizontalAlignment.esriTHACenter
             pTextSymbol.VerticalAlignment = esriTextVerticalAlignment.esriTVACenter
-            If Not m_pFeatureCursor Is Nothing Then
-                pFeature = m_pFeatureCursor.NextFeature
+            If Not pFeatureCursor Is Nothing Then
+                pFeature = pFeatureCursor.NextFeature
                 If pFeature Is Nothing Then Exit Sub
                 ' Only point features are labeled; for any other geometry type the cursor is not
                 ' read further.
@@ -354,7 +354,7 @@ Namespace Print
                                     AddAnnoElement(pFeature.Shape, pTextSymbol)
                                 End If
                             End If
-                            pFeature = m_pFeatureCursor.NextFeature
+                            pFeature = pFeatureCursor.NextFeature
                         End While
 
                 End Select
