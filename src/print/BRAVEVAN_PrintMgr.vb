@@ -366,8 +366,7 @@ Namespace Print
         ''' </summary>
         ''' <returns></returns>
         Private Function DrawPrintAnno() As Boolean
-            Dim BFlag As Boolean = False
-            Return BFlag
+            Return False
         End Function
 
         ''' <summary>
