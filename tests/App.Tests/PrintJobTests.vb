@@ -346,7 +346,7 @@ Public Class PrintJobTests
                    Assert.True(Layout(view).CheckMxFile(target))
                    Assert.Equal(Path.GetFullPath(target), Path.GetFullPath(mgr.MapDocument.DocumentFilename))
 
-                   CType(Elements(Layout(view)).OfType(Of ITextElement)().First(Function(t) t.Text = "1:500"), ITextElement).Text = "1:2000"
+                   Elements(Layout(view)).OfType(Of ITextElement)().First(Function(t) t.Text = "1:500").Text = "1:2000"
                    script.Answer(DialogResult.OK)
                    mgr.SaveTemplate()
                    Dim doc As IMapDocument = New MapDocument
