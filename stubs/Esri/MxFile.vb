@@ -209,7 +209,7 @@ Namespace ESRI.ArcGIS.Carto
                 Dim s As TextSymbol = CType(t.Symbol, TextSymbol)
                 x = doc.CreateElement("Text")
                 Dim p As IPoint = TryCast(t.Geometry, IPoint)
-                If p Is Nothing AndAlso t.Geometry IsNot Nothing Then p = CType(t.Geometry.Envelope, IEnvelope).LowerLeft
+                If p Is Nothing AndAlso t.Geometry IsNot Nothing Then p = t.Geometry.Envelope.LowerLeft
                 If p IsNot Nothing Then
                     x.SetAttribute("x", p.X.ToString("R", Inv))
                     x.SetAttribute("y", p.Y.ToString("R", Inv))
